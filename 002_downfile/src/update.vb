@@ -1,0 +1,55 @@
+Option Explicit On 
+
+Imports Microsoft.VisualBasic
+Imports System.Net
+Imports System.IO
+
+Public Class update
+
+    Public Shared Function DownFile(ByVal URL As String, ByVal Filename As String, ByVal Prog As System.Windows.Forms.ProgressBar) As String
+
+        Dim buffer As Byte()
+        Dim tmp_hr As HttpWebRequest
+        Dim tmp_rp As HttpWebResponse
+
+        Try
+
+            tmp_hr = CType(WebRequest.Create(URL), System.Net.HttpWebRequest)
+
+            tmp_rp = CType(tmp_hr.GetResponse(), System.Net.HttpWebResponse)
+
+            Dim fileSize As Long = tmp_rp.ContentLength
+
+            'the length of the requested file
+            If fileSize > 0 Then
+                Prog.Maximum = CInt(fileSize)
+            End If
+
+            Dim DataStream As Stream = tmp_rp.GetResponseStream()
+            Dim FileStream As Stream = New FileStream(Filename, FileMode.Create)
+            Dim lFilebyWrite As Long = 0
+            buffer = New Byte(1024) {}
+            Dim lReadbyte As Integer = DataStream.Read(buffer, 0, buffer.Length)
+
+            'loop while Reading file
+            While (lReadbyte > 0)
+                Application.DoEvents()
+                lFilebyWrite += lReadbyte
+                FileStream.Write(buffer, 0, lReadbyte)
+                Prog.Value = CInt(Math.Min(lFilebyWrite, CLng(Prog.Maximum)))
+                lReadbyte = DataStream.Read(buffer, 0, buffer.Length)
+            End While
+
+            FileStream.Close()
+            DataStream.Close()
+
+            Return "1"
+
+        Catch ex As Exception
+            Return ex.ToString()
+        Finally
+            Beep()
+        End Try
+    End Function
+
+End Class

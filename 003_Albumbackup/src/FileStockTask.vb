@@ -1,0 +1,172 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Linq
+
+Public Class FileStockTask
+    Private Const sUserAgent As String = "Mozilla/4.0 (compatible; MSIE 7.0; Windows NT 5.2; .NET CLR 1.1.4322; .NET CLR 2.0.50727)"
+    Private Const sContentType As String = "application/x-www-form-urlencoded"
+    Private Const sRequestEncoding As String = "gb2312"
+    Private Const sResponseEncoding As String = "gb2312"
+    Public filePath As String
+    Public ipAddress As IPAddress
+
+    Public StopThread As Boolean = True '''''''''''''''''''''''''''''''' 是否循环开关
+
+    Private Form_new As Form1 '定义form1为Form_new
+
+    Public Sub New(Optional Form_new As Form1 = Nothing)
+        Me.Form_new = Form_new
+    End Sub
+
+    Public Sub Server()
+        Dim listener As New TcpListener(IPAddress.Any, Port)
+        Try
+            listener.Start()
+        Catch ex As Exception
+            log_sc(Port & " 重新启动失败，可能 " & Port & "继续在运行.")
+            Return
+        End Try
+
+        log_sc("等待连接... " & Port)
+
+        While (StopThread)
+
+            Dim client As TcpClient = listener.AcceptTcpClient()
+            client.SendTimeout = 5000
+            log_sc("1.已连接到客户端.")
+
+            Dim remoteEndPoint As System.Net.IPEndPoint = client.Client.RemoteEndPoint
+            Dim remoteIp As System.Net.IPAddress = remoteEndPoint.Address
+            Dim remoteIpString As String = remoteIp.ToString()
+            log_sc("1.Connected from: " & remoteIpString)
+
+            Dim ip_string As String = ""
+            ip_string = remoteIpString
+
+            Dim stream As NetworkStream = client.GetStream()
+            Dim data As Byte() = New [Byte](10 * 1024 * 5) {}
+            Dim bytesRead As Int32
+            Dim received As String = ""
+
+            While True
+                Try
+                    bytesRead = stream.Read(data, 0, data.Length)
+
+                    If bytesRead = 0 Then
+                        log_sc("客户端已关闭连接.")
+                        Exit While '跳出循环
+                    End If
+                    received &= Encoding.UTF8.GetString(data, 0, bytesRead)
+                Catch ex As Exception
+                    received = ""
+                    Exit While
+                End Try
+            End While
+
+            log_sc(Port & "接收到消息" & received & " remoteIpString=" & remoteIpString)
+            stream.Close()
+            client.Close()
+
+            '收到注册消息
+            Dim byte_md5 As Byte()
+            Dim str_md5 As String
+            Try
+                byte_md5 = Convert.FromBase64String(received)
+
+                str_md5 = Encoding.UTF8.GetString(byte_md5)
+            Catch ex As Exception
+                str_md5 = ""
+            End Try
+
+            log_sc(Port & "接收到注册消息" & str_md5 & " remoteIpString=" & remoteIpString)
+
+            '数据内容
+            Dim array_md5() As String
+            array_md5 = Split(str_md5, ",")
+            If array_md5(0) = "2" And array_md5.Count = 9 Then
+                Dim shijian_md5 = array_md5(1)
+                Dim name As String = array_md5(2)
+                Dim port_str As String = array_md5(3)
+
+                '验证MD5值
+                Dim ddssjjcsj As String = sjjc_md5(pass & remoteIpString)
+                If (ddssjjcsj = shijian_md5) Then
+                    '计算成功
+                    If ip_string <> hy.ip Then
+
+                        If getwym(remoteIpString) = "" Then
+                            '添加到主机列表
+                            AddOrUpdateHost(array_md5(2), remoteIpString, Convert.ToInt32(array_md5(3)), array_md5(4), array_md5(5), array_md5(7), array_md5(8))
+                            Dim 端口号str As String = getwddk(array_md5(4))
+                            Dim 端口号fswj As String = getwddk_cswj(array_md5(4))
+                            qd_server(端口号str, remoteIpString)
+                            fswj_server(端口号fswj, remoteIpString)
+                            TasksClass_fswj.fsxx(array_md5(4), 0, Form_new)
+                            Form_new.list()
+                        Else
+                            ' 更新主机列表信息
+                            '添加到主机列表
+                            AddOrUpdateHost(array_md5(2), remoteIpString, Convert.ToInt32(array_md5(3)), array_md5(4), array_md5(5), array_md5(7), array_md5(8))
+                            Dim qdServerTask As Integer = getwddk(array_md5(4))
+                            Dim serverTask As Integer = getwddk_cswj(array_md5(4))
+                            If qdServerTask > 0 Then
+                                If IsPortInUse(qdServerTask) = False Then
+                                    qd_server(qdServerTask, remoteIpString)
+                                End If
+                            End If
+
+                            If serverTask > 0 Then
+                                If IsPortInUse(serverTask) = False Then
+                                    fswj_server(serverTask, remoteIpString)
+                                End If
+                            End If
+                            Form_new.list()
+                        End If
+                        'form1  删除无用数据
+                        If array_md5(6) = 0 Then
+                            TasksClass_fswj.fsxx(array_md5(4), 1, Form_new)
+                        End If
+
+                        '循环遍历HostList并输出
+                        Try
+                            For Each host As HostInfo In HostList
+                                log_sc("udp stock Name:" & host.Name & ", IP: " & host.IP & ",wddk:" & host.wddk & ",dfdk:" & host.dfdk & ",wddk_cswj:" & host.wddk_cswj)
+                            Next
+                        Catch ex As Exception
+
+                        End Try
+
+                    End If
+
+                End If
+
+            End If
+        End While
+
+        listener.Stop()
+
+    End Sub
+
+    '启动任务转发	serverIpAddress
+    Private Sub qd_server(dk As Integer, ip As String)
+        Dim resumableTask As New jswj_TasksClass_Server(Form_new)
+        Dim thread As New Thread(AddressOf resumableTask.Server)
+        resumableTask.serverPort = dk
+        resumableTask.ipbs = ip
+        thread.Start()
+    End Sub
+
+    '启动文件任务	serverIpAddress
+    Private Sub fswj_server(dk As Integer, ip As String)
+        Dim resumableTask As New TasksClass_Server()
+        Dim thread As New Thread(AddressOf resumableTask.Server)
+        resumableTask.ipbs = ip
+        resumableTask.port = dk
+        thread.Start()
+    End Sub
+
+End Class
