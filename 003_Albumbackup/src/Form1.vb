@@ -470,7 +470,7 @@ Public Class Form1
             If Not String.IsNullOrEmpty(wym) Then
                 ' With a phone selected, only that phone's subfolder, as named by getname, is
                 ' counted.
-                directoryPath = directoryPath & "\" & getname(wym)
+                directoryPath = IO.Path.Combine(directoryPath, getname(wym))
             End If
         End If
         ' 定义要获取的图片文件的扩展名
@@ -492,7 +492,7 @@ Public Class Form1
     End Function
     Private Function zpzstj(sjml As String) As Long
         ' 指定目录路径
-        Dim directoryPath As String = currentDirectory & "\" & sjml
+        Dim directoryPath As String = IO.Path.Combine(currentDirectory, sjml)
         clsDb.jcml(directoryPath)
         Console.WriteLine("路径: " & directoryPath)
 
@@ -507,7 +507,7 @@ Public Class Form1
     End Function
     Private Function spzstj(sjml As String) As Long
         ' 指定目录路径
-        Dim directoryPath As String = currentDirectory & "\" & sjml
+        Dim directoryPath As String = IO.Path.Combine(currentDirectory, sjml)
         Console.WriteLine("路径: " & directoryPath)
         clsDb.jcml(directoryPath)
         ' 定义要获取的视频文件的扩展名
@@ -656,5 +656,16 @@ Public Class Form1
         Else
             help.Show()
         End If
+    End Sub
+
+    ' Starts the registration server on GlobalPort.Port and the announcement on the private networks.
+    Private Sub openserver()
+        Dim serverThread As New Thread(AddressOf Tasks_server.Server)
+        serverThread.Start()
+        Dim gb As New udpserver_TasksClass
+        gb.message = GlobalPort.pass
+        gb.userwym = GlobalPort.sbwym
+        Dim gbThread As New Thread(AddressOf gb.gb)
+        gbThread.Start()
     End Sub
 End Class

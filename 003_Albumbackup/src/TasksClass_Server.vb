@@ -84,23 +84,23 @@ Public Class TasksClass_Server
                 If Not String.IsNullOrEmpty(receivedMessage) Then
                     If Mid(receivedMessage, 1, 2) = "4," Then
                         RaiseEvent GlobalVariableChanged_Server("0")    '完成任务，有一个文件夹完成后就发一次而消息，因为文件夹是一个单独的任务是通过任务队列识别的
-                        Dim delml As String = "temp\" + receivedMessage.Replace("del", "")
-                        If IsUnderFolder("temp\", delml) AndAlso IO.Directory.Exists(delml) Then
+                        Dim delml As String = IO.Path.Combine("temp", Split(receivedMessage, ",")(1).Replace("del", ""))
+                        If IsUnderFolder("temp" & IO.Path.DirectorySeparatorChar, delml) AndAlso IO.Directory.Exists(delml) Then
                             IO.Directory.Delete(delml, True)    '删除整个目录
                         End If
                     End If
 
                     If Mid(receivedMessage, 1, 2) = "2," Or Mid(receivedMessage, 1, 2) = "1," Then
                         Dim receivedMessage_array As String() = Split(receivedMessage, ",")
-                        receivedMessage_array(1) = receivedMessage_array(1).Replace("/", "\")
+                        receivedMessage_array(1) = receivedMessage_array(1).Replace("/", IO.Path.DirectorySeparatorChar)
 
                         serverPort_wj = receivedMessage_array(2)
                         Dim wjml As String
                         Dim jcml As String
                         If CType(receivedMessage_array(0), Double) = 2 Then
-                            jcml = "temp\"
+                            jcml = "temp" & IO.Path.DirectorySeparatorChar
                         Else
-                            jcml = "file\"
+                            jcml = "file" & IO.Path.DirectorySeparatorChar
                         End If
                         wjml = jcml + receivedMessage_array(1)  '文件名(目录)路径
 

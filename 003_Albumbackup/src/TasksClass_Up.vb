@@ -24,7 +24,7 @@ Public Class TasksClass_up
                 If myVer < NewVer Then
                     If MessageBox.Show(GlobalVariables.jsbmc + "有新的版本是否现在就升级？", "升级提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                         Try
-                            Process.Start(IO.Directory.GetCurrentDirectory() & "\Albumbackup_NOTESUPDATE.exe", myVer)
+                            Process.Start(IO.Path.Combine(IO.Directory.GetCurrentDirectory(), "Albumbackup_NOTESUPDATE.exe"), myVer)
                             Application.Exit()
                             End
 

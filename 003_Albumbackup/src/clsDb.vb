@@ -25,7 +25,7 @@ Public Class clsDb
 
 #Region "声明数据库连接串"
     Private Shared AppPath As New Text.StringBuilder
-    Private Shared DBName As String = AppPath.Append(String.Format("{0}\{1}", IO.Path.GetDirectoryName(Application.ExecutablePath), "")).ToString & "System.red.dll"
+    Private Shared DBName As String = AppPath.Append(String.Format("{0}{1}{2}", IO.Path.GetDirectoryName(Application.ExecutablePath), IO.Path.DirectorySeparatorChar, "")).ToString & "System.red.dll"
     Public Shared ConnectionString As String = "Data Source=" & DBName & ";New=False;Version=3;datetimeformat=CurrentCulture"
 #End Region
 
@@ -806,7 +806,7 @@ Public Class clsDb
             If lx = "1" Then '如果包含日志文件，上传日志文件,包含数据库
                 Dim strFilePath As String = ""
                 log_close()
-                strFilePath = System.Environment.CurrentDirectory.ToString & "\" & "esys.dll"
+                strFilePath = IO.Path.Combine(System.Environment.CurrentDirectory.ToString, "esys.dll")
                 Dim fileinfo_zip As New FileInfo(strFilePath)
                 If File.Exists(strFilePath) Then
                     strFilePath = fileinfo_zip.FullName
@@ -853,11 +853,11 @@ Public Class clsDb
             currentDirectory = GlobalPort.currentDirectory
         End If
         jcml(currentDirectory)
-        url = currentDirectory & "\" & sjml
+        url = IO.Path.Combine(currentDirectory, sjml)
         jcml(url)
-        url = url & "\" & ml
+        url = IO.Path.Combine(url, ml)
         jcml(url)
-        url = url & "\"
+        url = url & IO.Path.DirectorySeparatorChar
         Return url
     End Function
 

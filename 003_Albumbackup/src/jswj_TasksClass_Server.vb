@@ -471,7 +471,7 @@ Public Class jswj_TasksClass_Server
         Dim ml As String = threadArgs.ml
         Dim path As String = clsDb.savepath(getname(wym), ml)
         Dim wjmc1 As String = System.IO.Path.GetFileNameWithoutExtension(wjmc)
-        Dim wjmc_path As String = "temp\" & System.IO.Path.GetFileNameWithoutExtension(wjmc)
+        Dim wjmc_path As String = IO.Path.Combine("temp", System.IO.Path.GetFileNameWithoutExtension(wjmc))
         Dim tb_jysl As Integer
         If Not IO.Directory.Exists(wjmc_path) Then
             IO.Directory.CreateDirectory(wjmc_path)
@@ -483,7 +483,7 @@ Public Class jswj_TasksClass_Server
         While bz = True
             jysl = 0
             For i As Integer = 0 To sl - 1
-                Dim wjmc_lj2 As String = wjmc_path & "\" & "part_" & i.ToString & ".dat"
+                Dim wjmc_lj2 As String = IO.Path.Combine(wjmc_path, "part_" & i.ToString & ".dat")
                 If File.Exists(wjmc_lj2) Then
                     tb_jysl = 1
                     Dim fileInfo_t As New System.IO.FileInfo(wjmc_lj2)
@@ -787,14 +787,14 @@ Public Class jswj_TasksClass_Server
         Return result
     End Function
     Public Function getzpzs(sjml As String) As Long
-        Dim TargetDirectory As String = GlobalPort.currentDirectory & "\" & sjml
+        Dim TargetDirectory As String = IO.Path.Combine(GlobalPort.currentDirectory, sjml)
         Dim fileExtensions As String() = {".jpg", ".jpeg", ".png", ".bmp", ".gif", ".tiff", ".webp", ""}
         Dim fileCount As Integer = GetFileCount(TargetDirectory, fileExtensions)
         Console.WriteLine("图片数量 " & fileCount)
         Return fileCount
     End Function
     Public Function getspzs(sjml As String) As Long
-        Dim TargetDirectory As String = GlobalPort.currentDirectory & "\" & sjml
+        Dim TargetDirectory As String = IO.Path.Combine(GlobalPort.currentDirectory, sjml)
         Dim fileExtensions As String() = {".mp4", ".avi", ".mov", ".wmv", ".mkv"}
         Dim fileCount As Integer = GetFileCount(TargetDirectory, fileExtensions)
         Console.WriteLine("视频数量" & fileCount)

@@ -26,7 +26,7 @@ Public Class udpserver_TasksClass
                     Dim broadcastAddress1 As New IPAddress(localAddressBytes)
                     If IsPrivateIPAddress(localIPAddress) Then
                         clsDb.log_sc("发送广播 This is a private IP address." & broadcastAddress1.ToString)
-                        setip(localIPAddress.ToString)
+                        GlobalHy.setip(localIPAddress.ToString)
                         fs(broadcastAddress1, localIPAddress.ToString)
                     Else
                         clsDb.log_sc("This is a public IP address.")

@@ -98,23 +98,23 @@ Public Class Form1
             MessageBox.Show(language.GetString("String5"), language.GetString("String2"), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
         If zt = "1" And ProgressBar1.Value = ProgressBar1.Maximum Then
-            If File.Exists(Directory.GetCurrentDirectory & "\" & cxname) Then
-                File.Delete(Directory.GetCurrentDirectory & "\" & cxname)
+            If File.Exists(Path.Combine(Directory.GetCurrentDirectory, cxname)) Then
+                File.Delete(Path.Combine(Directory.GetCurrentDirectory, cxname))
             End If
-            If File.Exists(Directory.GetCurrentDirectory & "\" & filename) Then
-                Rename(Directory.GetCurrentDirectory & "\" & filename, Directory.GetCurrentDirectory & "\" & cxname) '↓重命名文件
+            If File.Exists(Path.Combine(Directory.GetCurrentDirectory, filename)) Then
+                Rename(Path.Combine(Directory.GetCurrentDirectory, filename), Path.Combine(Directory.GetCurrentDirectory, cxname)) '↓重命名文件
             End If
             lblZt.Text = language.GetString("String6")
             If MessageBox.Show(language.GetString("String6"), language.GetString("String2"), MessageBoxButtons.OK, MessageBoxIcon.Information) = DialogResult.OK Then
-                If File.Exists(Directory.GetCurrentDirectory & "\" & cxname) Then
-                    System.Diagnostics.Process.Start(Directory.GetCurrentDirectory & "\" & cxname)
+                If File.Exists(Path.Combine(Directory.GetCurrentDirectory, cxname)) Then
+                    System.Diagnostics.Process.Start(Path.Combine(Directory.GetCurrentDirectory, cxname))
                 End If
                 Dispose()
                 Application.Exit()
             End If
         Else
-            If File.Exists(Directory.GetCurrentDirectory & "\" & filename) Then
-                File.Delete(Directory.GetCurrentDirectory & "\" & filename)
+            If File.Exists(Path.Combine(Directory.GetCurrentDirectory, filename)) Then
+                File.Delete(Path.Combine(Directory.GetCurrentDirectory, filename))
             End If
 
             MessageBox.Show(language.GetString("String8"), language.GetString("String2"), MessageBoxButtons.OK, MessageBoxIcon.Information)
