@@ -5,6 +5,7 @@ Imports System.Reflection
 ''' window that stays open is handed to OnForm. Mono's message box keeps its text in the field msgbox_text.
 ''' </summary>
 Public Class MessageBoxes
+    Implements IDisposable
     Public ReadOnly Texts As New List(Of String)
     Public Answer As DialogResult = DialogResult.OK
     Public OnForm As Action(Of Form)
@@ -12,6 +13,10 @@ Public Class MessageBoxes
 
     Public Sub New()
         timer.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        timer.Dispose()
     End Sub
 
     Private Sub timer_Tick(sender As Object, e As EventArgs) Handles timer.Tick

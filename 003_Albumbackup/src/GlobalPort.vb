@@ -92,7 +92,8 @@ Public Module GlobalPort
 End Module
 
 Public Module GlobalHy
-    Public hy As New hy_data
+    ' This PC has no account on the web service: the feedback goes with an empty one.
+    Public hy As New hy_data With {.user = "", .pass = ""}
     Public xzsj_js As Date
 
     Public Sub setwz(ByVal wz As String)
@@ -107,6 +108,6 @@ Public Module GlobalHy
     End Sub
 
     Public Sub clear()
-        hy = New hy_data
+        hy = New hy_data With {.user = "", .pass = ""}
     End Sub
 End Module

@@ -76,10 +76,11 @@ Public Class AlbumbackupTests
         GlobalVariables.AddOrUpdateHost_gb("Pixel", "10.77.0.2", 0, "w1", "7001")
         Dim window As New Form1
         window.Show()
-        Dim boxes As New MessageBoxes
-        window.ToolStripButton5.PerformClick()
-        window.Hide()
-        Assert.Equal({"Select the phone to delete first."}, boxes.Texts)
+        Using boxes As New MessageBoxes
+            window.ToolStripButton5.PerformClick()
+            window.Hide()
+            Assert.Equal({"Select the phone to delete first."}, boxes.Texts)
+        End Using
 
         delsb("w1")
         Assert.False(issblist("w1"))
