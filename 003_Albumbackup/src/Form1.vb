@@ -16,6 +16,12 @@ Public Class Form1
     Public Shared myVer As Integer = 1
     ' 捕获 FormClosing 事件
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' Only the user's close is turned into hiding; Application.Exit from the update check ends the program,
+        ' so the tray icon goes first, as on the other ways out.
+        If e.CloseReason <> CloseReason.UserClosing Then
+            formclose()
+            Exit Sub
+        End If
         ' 阻止窗口关闭
         e.Cancel = True
         ' 隐藏窗口

@@ -17,7 +17,8 @@ Public Module GlobalPort
     Public wdip1 As String
     Public wdip2 As String
     Public datesj As Date = Now
-    Public dhtime As Date
+    ' No transfer yet, so the busy picture stays off.
+    Public dhtime As Date = Now.AddMinutes(-1)
     Public writelog As Integer = 0
     Public writetime As Date
     Public Port_xx As Integer = 7080
