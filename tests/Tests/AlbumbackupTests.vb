@@ -75,10 +75,8 @@ Public Class AlbumbackupTests
         Globalsblist.AddOrUpdateSb("Pixel", "w1", "2026-12-01 10:00:00", "", "", "2026-12-01 10:00:00", "10.77.0.2", "7000")
         GlobalVariables.AddOrUpdateHost_gb("Pixel", "10.77.0.2", 0, "w1", "7001")
         Dim window As New Form1
-        window.Show()
         Using boxes As New MessageBoxes
             window.ToolStripButton5.PerformClick()
-            window.Hide()
             Assert.Equal({"Select the phone to delete first."}, boxes.Texts)
         End Using
 

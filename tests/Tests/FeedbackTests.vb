@@ -3,7 +3,7 @@ Public Class FeedbackTests
     Public Sub A14_Submit_AnswersEmptyText_BadEmail_AndSends()
         FreshDatabase()
         Using service As New Service("1"), boxes As New MessageBoxes
-            WebRequest.DefaultWebProxy = New WebProxy(service.Proxy)
+            service.UseAsProxy()
             Dim window As New yjfk
             window.Show()
             window.Button1.PerformClick()
@@ -23,7 +23,7 @@ Public Class FeedbackTests
     Public Sub A14_WithTheLogOption_TheLogIsUploadedUnderTheFeedbacksNumber()
         FreshDatabase()
         Using service As New Service("1")
-            WebRequest.DefaultWebProxy = New WebProxy(service.Proxy)
+            service.UseAsProxy()
             GlobalPort.writelog = 1
             log_open()
             clsDb.log_sc("phone Pixel connected")

@@ -10,6 +10,7 @@ Imports System.Net.Sockets
 Public Module Helpers
     Public ReadOnly Output As String = AppDomain.CurrentDomain.BaseDirectory
     Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(Output, "..", "..", "..", "..", ".."))
+    Private ReadOnly systemProxy As IWebProxy = WebRequest.DefaultWebProxy
 
     ''' <summary>
     ''' clsDb finds System.red.dll beside the running program, which here is the test host, so the tests point
@@ -92,7 +93,13 @@ Public Module Helpers
             End Get
         End Property
 
+        ' The requests of the program's own code in this process go to the stand-in until Dispose.
+        Public Sub UseAsProxy()
+            WebRequest.DefaultWebProxy = New WebProxy(Proxy)
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
+            WebRequest.DefaultWebProxy = systemProxy
             program.Kill()
         End Sub
     End Class

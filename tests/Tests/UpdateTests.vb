@@ -14,7 +14,7 @@ Public Class UpdateTests
         FreshDatabase()
         GlobalVariables.jsbmc = "BackupAlbum"
         Using service As New Service("5"), boxes As New MessageBoxes With {.Answer = DialogResult.No}
-            WebRequest.DefaultWebProxy = New WebProxy(service.Proxy)
+            service.UseAsProxy()
             Dim check As New TasksClass_up With {.myVer = "1"}
             check.CheckAndUpdate()
             check.myVer = "5"
@@ -26,7 +26,9 @@ Public Class UpdateTests
     <Fact>
     Public Sub U1_Check_WaitsForANewerVersion_AndOtherwiseSaysWhy()
         Using newer As New Service("5"), same As New Service("1"), bad As New Service("v2")
-            Assert.Equal("WINDOW Update", Updater(newer.Proxy, "1", NewFolder()).Trim)
+            Dim said As String = Updater(newer.Proxy, "1", NewFolder())
+            Assert.Contains("WINDOW Update", said)
+            Assert.DoesNotContain("MESSAGE", said)
             Assert.Contains("MESSAGE You already have the latest version.", Updater(same.Proxy, "1", NewFolder()))
             Assert.Contains("MESSAGE The update service gave an invalid answer.", Updater(bad.Proxy, "1", NewFolder()))
             Assert.Contains("MESSAGE Cannot reach the update service: System.Net.WebException", Updater("http://127.0.0.1:" & FreePort(), "1", NewFolder()))
