@@ -31,7 +31,7 @@ Public Class GlobalVariables
     ''' Fields 2, 3, 4 and 8 of a registration over UDP: the phone's name, address and file port.
     ''' </summary>
     Public Shared Function AddOrUpdateHost_gb(ByVal name As String, ByVal ip As String, ByVal zt As Integer, ByVal wym As String, ByVal dfdk_cswj As String) As HostInfo
-        Dim host As HostInfo = HostList.FirstOrDefault(Function(h) h.wym = wym)
+        Dim host As HostInfo = ByWym(wym)
         If host Is Nothing Then
             host = New HostInfo With {.wym = wym, .wddk = portcswj_find(), .wddk_cswj = portcswj_find()}
             HostList.Add(host)
@@ -44,38 +44,46 @@ Public Class GlobalVariables
         Return host
     End Function
 
+    Private Shared Function ByWym(ByVal wym As String) As HostInfo
+        Return HostList.FirstOrDefault(Function(h) h.wym = wym)
+    End Function
+
+    Private Shared Function ByIp(ByVal ip As String) As HostInfo
+        Return HostList.FirstOrDefault(Function(h) h.IP = ip)
+    End Function
+
     Public Shared Function getwym(ByVal ip As String) As String
-        Dim host As HostInfo = HostList.FirstOrDefault(Function(h) h.IP = ip)
+        Dim host As HostInfo = ByIp(ip)
         Return If(host Is Nothing, "", host.wym)
     End Function
 
     Public Shared Function getwddk(ByVal wym As String) As Integer
-        Dim host As HostInfo = HostList.FirstOrDefault(Function(h) h.wym = wym)
+        Dim host As HostInfo = ByWym(wym)
         Return If(host Is Nothing, 0, host.wddk)
     End Function
 
     Public Shared Function getwddk_cswj(ByVal wym As String) As Integer
-        Dim host As HostInfo = HostList.FirstOrDefault(Function(h) h.wym = wym)
+        Dim host As HostInfo = ByWym(wym)
         Return If(host Is Nothing, 0, host.wddk_cswj)
     End Function
 
     Public Shared Function getdfdk(ByVal ip As String) As Integer
-        Dim host As HostInfo = HostList.FirstOrDefault(Function(h) h.IP = ip)
+        Dim host As HostInfo = ByIp(ip)
         Return If(host Is Nothing, 0, host.dfdk)
     End Function
 
     Public Shared Function getdfdk_cswj(ByVal ip As String) As String
-        Dim host As HostInfo = HostList.FirstOrDefault(Function(h) h.IP = ip)
+        Dim host As HostInfo = ByIp(ip)
         Return If(host Is Nothing, "", host.dfdk_cswj)
     End Function
 
     Public Shared Function getip(ByVal wym As String) As String
-        Dim host As HostInfo = HostList.FirstOrDefault(Function(h) h.wym = wym)
+        Dim host As HostInfo = ByWym(wym)
         Return If(host Is Nothing, "", host.IP)
     End Function
 
     Public Shared Function getname(ByVal wym As String) As String
-        Dim host As HostInfo = HostList.FirstOrDefault(Function(h) h.wym = wym)
+        Dim host As HostInfo = ByWym(wym)
         Return If(host Is Nothing, "", host.Name)
     End Function
 
