@@ -17,7 +17,6 @@ Public Class GlobalVariables
     Public Shared Sub AddOrUpdateHost(ByVal name As String, ByVal ip As String, ByVal zt As Integer, ByVal wym As String, ByVal dfdk As String, ByVal lx As String, ByVal dfdk_cswj As String)
         Dim host As HostInfo = AddOrUpdateHost_gb(name, ip, zt, wym, dfdk_cswj)
         host.dfdk = Val(dfdk)
-        host.lx = lx
         If Globalsblist.issblist(wym) Then
             Globalsblist.setport(wym, dfdk)
         Else
@@ -111,7 +110,6 @@ Public Class HostInfo
     Public Name As String
     Public IP As String
     Public wym As String
-    Public lx As String
     ' This PC's ports for the phone: the jswj server and the TasksClass_Server.
     Public wddk As Integer
     Public wddk_cswj As Integer
