@@ -556,7 +556,7 @@ Public Class Form1
 
     Private Sub ToolStripButton7_Click(sender As Object, e As EventArgs) Handles ToolStripButton7.Click
         If MsgBox(Global_language.language.GetString("form_a19"), MsgBoxStyle.Question + MsgBoxStyle.OkCancel, Global_language.language.GetString("frmdef_str2")) = MsgBoxResult.Ok Then
-            ' FormClosing cancels every close, so exit goes through Environment.Exit. The tray
+            ' FormClosing turns the user's close into hiding, so exit goes through Environment.Exit. The tray
             ' icon is disposed first so it does not stay in the notification area.
             NotifyIcon1.Dispose()
             Environment.Exit(0)

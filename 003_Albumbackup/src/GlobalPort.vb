@@ -13,9 +13,10 @@ Public Module GlobalPort
     Public mdkey As String = "BackupAlbum"
     Public sbwym As String
     Public currentDirectory As String
-    Public wdip As String
-    Public wdip1 As String
-    Public wdip2 As String
+    ' Form1.hqip fills these with this PC's private addresses; an unfilled one stays empty.
+    Public wdip As String = ""
+    Public wdip1 As String = ""
+    Public wdip2 As String = ""
     Public datesj As Date = Now
     ' No transfer yet, so the busy picture stays off.
     Public dhtime As Date = Now.AddMinutes(-1)
