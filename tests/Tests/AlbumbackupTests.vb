@@ -85,4 +85,70 @@ Public Class AlbumbackupTests
         Assert.Equal("", GlobalVariables.getwym("10.77.0.2"))
         Assert.Equal(0L, clsDb.ExecuteScalar("select count(*) from sblist"))
     End Sub
+
+    <Fact>
+    Public Sub A9_APhoneOnNoneOfThePCsNetworks_GetsNoAnswer()
+        FreshDatabase()
+        loadxt()
+        Dim phone As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        phone.Start()
+        Globalsblist.AddOrUpdateSb("Pixel", "w1", "", "", "", "2026-12-01 10:00:00", "127.0.0.1", CType(phone.LocalEndpoint, IPEndPoint).Port.ToString)
+        GlobalVariables.AddOrUpdateHost_gb("Pixel", "127.0.0.1", 0, "w1", "7001")
+        GlobalPort.wdip = "10.77.0.1"
+        Try
+            TasksClass_fswj.fsxx("w1", "0", New Form1)
+            Using registration As Sockets.TcpClient = phone.AcceptTcpClient()
+                Assert.Equal(0, registration.GetStream().Read(New Byte(99) {}, 0, 100))
+            End Using
+        Finally
+            GlobalPort.wdip = ""
+            phone.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub A15_A16_HelpOpensAnewOnceClosed_AboutIsADialog()
+        FreshDatabase()
+        Dim window As New Form1
+        window.ToolStripButton3.PerformClick()
+        Dim first As Albumbackup.help = Application.OpenForms.OfType(Of Albumbackup.help).Single()
+        Assert.True(first.Visible)
+        first.Close()
+        window.ToolStripButton3.PerformClick()
+        Dim second As Albumbackup.help = Application.OpenForms.OfType(Of Albumbackup.help).Single()
+        Assert.True(second.Visible)
+        Assert.NotSame(first, second)
+        second.Close()
+
+        Dim about As Form = Nothing
+        Dim modal As Boolean = False
+        Using boxes As New MessageBoxes With {.OnForm = Sub(f)
+                                                            about = f
+                                                            modal = f.Modal
+                                                            f.Close()
+                                                        End Sub}
+            window.ToolStripButton8.PerformClick()
+        End Using
+        Assert.IsType(Of AboutBox1)(about)
+        Assert.True(modal)
+    End Sub
+
+    <Fact>
+    Public Sub A18_Timer_ClearsTheStatusAfter3Minutes_AndShowsTheBusyPictureFor30Seconds()
+        Dim window As New Form1
+        Dim tick As Reflection.MethodInfo = GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim picture As Func(Of Color) = Function() CType(window.PictureBox1.Image, Bitmap).GetPixel(8, 8)
+        window.Label2.Text = "Pixel: receiving"
+        GlobalPort.datesj = Now.AddMinutes(-2)
+        GlobalPort.dhtime = Now.AddSeconds(-20)
+        tick.Invoke(window.Timer1, {EventArgs.Empty})
+        Assert.Equal("Pixel: receiving", window.Label2.Text)
+        Assert.Equal(Albumbackup.My.Resources.fz.GetPixel(8, 8), picture())
+
+        GlobalPort.datesj = Now.AddMinutes(-4)
+        GlobalPort.dhtime = Now.AddSeconds(-40)
+        tick.Invoke(window.Timer1, {EventArgs.Empty})
+        Assert.Equal("", window.Label2.Text)
+        Assert.Equal(Albumbackup.My.Resources._0.GetPixel(8, 8), picture())
+    End Sub
 End Class

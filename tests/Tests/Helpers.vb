@@ -38,8 +38,8 @@ Public Module Helpers
     ''' <summary>
     ''' Starts a program under Mono; its output is read when it ends (WaitFor).
     ''' </summary>
-    Public Function Start(ByVal exe As String, ByVal args As String, ByVal folder As String, Optional ByVal env As Dictionary(Of String, String) = Nothing, Optional ByVal netns As String = Nothing) As Process
-        Dim psi As New ProcessStartInfo(If(netns Is Nothing, "mono", "ip"), If(netns Is Nothing, "", "netns exec " & netns & " mono ") & """" & exe & """ " & args)
+    Public Function Start(ByVal exe As String, ByVal args As String, ByVal folder As String, Optional ByVal env As Dictionary(Of String, String) = Nothing, Optional ByVal netns As String = Nothing, Optional ByVal runtime As String = "mono") As Process
+        Dim psi As New ProcessStartInfo(If(netns Is Nothing, runtime, "ip"), If(netns Is Nothing, "", "netns exec " & netns & " " & runtime & " ") & """" & exe & """ " & args)
         psi.WorkingDirectory = folder
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
@@ -53,6 +53,20 @@ Public Module Helpers
         Dim p As Process = Process.Start(psi)
         p.StandardInput.Close()
         Return p
+    End Function
+
+    ' The namespaces of stubs/netns.sh, made ("up") or removed ("down"); making them needs root.
+    Public Sub Namespaces(ByVal command As String)
+        Process.Start("bash", """" & Path.Combine(Root, "stubs", "netns.sh") & """ " & command).WaitForExit()
+    End Sub
+
+    ' A copy of the built programs in a new folder, which the result names.
+    Public Function ProgramCopy(ByVal name As String) As String
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), name & "-" & Guid.NewGuid.ToString("N"))).FullName
+        For Each file As String In Directory.GetFiles(Output)
+            IO.File.Copy(file, Path.Combine(folder, Path.GetFileName(file)))
+        Next
+        Return folder
     End Function
 
     Public Function WaitFor(ByVal p As Process, ByVal seconds As Integer) As String

@@ -15,14 +15,10 @@ Public Class PairingTests
 
     <Fact>
     Public Sub A9_A10_A11_A19_PhonePairsBacksUpAndFetches()
-        Dim netns As String = Path.Combine(Root, "stubs", "netns.sh")
-        Process.Start("bash", """" & netns & """ down").WaitForExit()
-        Process.Start("bash", """" & netns & """ up").WaitForExit()
+        Namespaces("down")
+        Namespaces("up")
         Dim run As String = "pairing-" & Guid.NewGuid.ToString("N")
-        Dim pc As String = Folder(run, "pc")
-        For Each file As String In Directory.GetFiles(Output)
-            IO.File.Copy(file, Path.Combine(pc, Path.GetFileName(file)))
-        Next
+        Dim pc As String = ProgramCopy(run)
         Dim phoneDir As String = Folder(run, "phone")
         Dim album As String = Folder(run, "phone", "Camera")
         Using picture As New Bitmap(64, 48)
@@ -57,7 +53,7 @@ Public Class PairingTests
             Assert.Equal(1L, clsDb.ExecuteScalar("select count(*) from sblist"))
         Finally
             program.Kill()
-            Process.Start("bash", """" & netns & """ down").WaitForExit()
+            Namespaces("down")
         End Try
     End Sub
 End Class
