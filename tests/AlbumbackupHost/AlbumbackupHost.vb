@@ -33,8 +33,8 @@ Module AlbumbackupHost
             window.Close()
             Console.WriteLine("CLOSED " & window.Visible & " " & window.IsDisposed)
             GetType(NotifyIcon).GetMethod("OnMouseDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window.NotifyIcon1, {New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)})
-            Dim screen As Size = SystemInformation.PrimaryMonitorSize
             window.Button2.PerformClick()
+            Dim screen As Size = SystemInformation.PrimaryMonitorSize
             Console.WriteLine("SHOWN " & window.Visible & " " & window.WindowState.ToString & " " & (screen.Width - window.Right) & " " & (screen.Height - window.Bottom))
         ElseIf File.Exists("exit") Then
             timer.Stop()
