@@ -108,7 +108,7 @@ Public Class TasksClass_Server
                         If IO.Path.HasExtension(receivedMessage_array(1)) AndAlso IsUnderFolder(jcml, wjml) Then
                             clsDb.log_sc("开发传送多个分割文件.")
                             Dim thread2 As New Thread(AddressOf fswj)
-                            Dim wjmcs As New workwjmc(wjml, receivedMessage_array(0))
+                            Dim wjmcs As New workwjmc(wjml, receivedMessage_array(0), clientIPString, serverPort_wj)
                             thread2.Start(wjmcs)  '开始发送文件
                         Else
                             clsDb.log_sc("这不是一个文件路径.wjmc=" + wjml + " s(1)=" + receivedMessage_array(1))
@@ -183,8 +183,10 @@ Public Class TasksClass_Server
         Dim client As New TcpClient()
         client.SendTimeout = 5000
         Try
-            client.Connect(serverIP, serverPort_wj)
+            client.Connect(CType(obj, workwjmc).ip, CType(obj, workwjmc).port)
         Catch ex As Exception
+            client.Close()
+            RaiseEvent GlobalVariableChanged_Server("-1")
             Exit Sub
         End Try
 
@@ -220,9 +222,13 @@ End Class
 Class workwjmc
     Public wjmc As String
     Public lx As String
+    Public ip As String
+    Public port As Integer
 
-    Public Sub New(ByVal wjmc As String, ByVal lx As String)
+    Public Sub New(ByVal wjmc As String, ByVal lx As String, ByVal ip As String, ByVal port As Integer)
         Me.wjmc = wjmc
         Me.lx = lx
+        Me.ip = ip
+        Me.port = port
     End Sub
 End Class

@@ -50,6 +50,7 @@ Public Class jswj_TasksClass_Server
                 Exit While
             End Try
             client.SendTimeout = 5000
+            client.ReceiveTimeout = 5000
             log_sc("2.已连接到客户端.")
             Dim ipEndPoint As System.Net.IPEndPoint = client.Client.RemoteEndPoint
             Dim ipAddress As System.Net.IPAddress = ipEndPoint.Address
@@ -108,7 +109,7 @@ Public Class jswj_TasksClass_Server
                     Catch ex As Exception
                         wjmc = ""
                         log_sc("文件名解密失败")
-                        Exit Sub
+                        Continue While
                     End Try
                     sl = Convert.ToInt32(message(2))
                     wjfg = Convert.ToInt32(message(3))
@@ -119,10 +120,11 @@ Public Class jswj_TasksClass_Server
                     log_sc("开始收到要接收的文件名 =" & wjmc & "文件数量=" & sl & " 每个文件大小" & size & "最后一个文件大小" & size2 & "," & "目录名" & ml & " 唯一码" & wym)
                     RaiseEvent GlobalVariableChanged_Server("1", sl, wjmc)
                 Catch ex As Exception
+                    Continue While
                 End Try
                 Dim savepath As String = clsDb.savepath(getname(wym), ml)
                 log_sc("开始收到要接收的文件大,存放目录" & savepath & " | " & getname(wym) & " | " & ml)
-                Dim sj_wjdx As Long = sl * size - size + size2
+                Dim sj_wjdx As Long = CLng(sl) * size - size + size2
                 Dim file_kdwjdx As Long = 0
                 Dim file_d As String = savepath & wjmc
                 If Not IsPathInFolder(savepath, file_d) Then
@@ -261,7 +263,13 @@ Public Class jswj_TasksClass_Server
             crsj = 0
             Exit Sub
         End Try
-        Dim jsonArray As JArray = JArray.Parse(wjmc)
+        Dim jsonArray As JArray
+        Try
+            jsonArray = JArray.Parse(wjmc)
+        Catch ex As Exception
+            crsj = 0
+            Exit Sub
+        End Try
         Dim Jchenggong As Boolean = False
         Dim skjkz As Integer = 0
         '开始循环读json
@@ -292,6 +300,7 @@ Public Class jswj_TasksClass_Server
                 Next
             End If
         Next
+        crsj = 0
     End Sub
     ''' <summary>
     ''' 发送变化信息
@@ -588,6 +597,10 @@ Public Class jswj_TasksClass_Server
                 Environment.Exit(0)
             End Try
             log_sc("传输文件等待连接..." & s_port)
+            If Not listener.Server.Poll(50000000, SelectMode.SelectRead) Then
+                listener.Stop()
+                Exit Sub
+            End If
             Dim client As TcpClient = listener.AcceptTcpClient()
             client.SendTimeout = 5000
             Dim stream As NetworkStream = client.GetStream()

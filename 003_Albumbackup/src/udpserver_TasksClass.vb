@@ -62,19 +62,21 @@ Public Class udpserver_TasksClass
     End Function
     Private Sub fs(ipAddress1 As IPAddress, ip As String)
         Dim deviceName As String = Environment.MachineName
-        ' message is overwritten in place, so its value before this call goes into every later
-        ' packet.
-        message = hf_class.sjjc_md5(message & ip)
-        message = message & "," & deviceName & ",0," & userwym
+        ' message keeps the password, so each packet hashes it with its own address.
+        Dim packet As String = hf_class.sjjc_md5(message & ip)
+        packet = packet & "," & deviceName & ",0," & userwym
         Dim client As New UdpClient()
         Dim serverPort As Integer = 7072
         ' Sending to a broadcast address fails with a SocketException unless this option is set
         ' first.
-        client.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.Broadcast, 1)
-        client.Connect(ipAddress1, serverPort)
-        Dim data As Byte() = Encoding.UTF8.GetBytes(message)
-        client.Send(data, data.Length)
-        client.Close()
+        Try
+            client.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.Broadcast, 1)
+            client.Connect(ipAddress1, serverPort)
+            Dim data As Byte() = Encoding.UTF8.GetBytes(packet)
+            client.Send(data, data.Length)
+        Finally
+            client.Close()
+        End Try
     End Sub
 
 End Class
