@@ -36,7 +36,12 @@ Public Class clsDb
         conn.Open() : cmd = conn.CreateCommand
         cmd.CommandText = sql
         Dim reader As System.Data.SQLite.SQLiteDataReader
-        reader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            reader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            conn.Dispose()
+            Throw
+        End Try
         cmd.Dispose()
         Return reader
     End Function
@@ -48,8 +53,11 @@ Public Class clsDb
         Conn.Open() : cmd = Conn.CreateCommand
         cmd.CommandText = sql
         Dim obj As Object
-        obj = cmd.ExecuteScalar
-        Conn.Close() : cmd.Dispose() : Conn.Dispose()
+        Try
+            obj = cmd.ExecuteScalar
+        Finally
+            Conn.Close() : cmd.Dispose() : Conn.Dispose()
+        End Try
         Return obj
     End Function
     Public Shared Sub ExecuteNonQuery_Thread(ByVal sql As String)
@@ -74,19 +82,20 @@ Public Class clsDb
     End Function
 
     Public Shared Function ExecuteNonQuery(ByVal sql As String) As Integer
+        Dim Num As Integer
         Try
-            Dim Num As Integer
-            Dim Conn As System.Data.SQLite.SQLiteConnection = New System.Data.SQLite.SQLiteConnection
-            Dim Cmd As New System.Data.SQLite.SQLiteCommand
-            Conn.ConnectionString = ConnectionString
-            Conn.Open() : Cmd = Conn.CreateCommand
-            Cmd.CommandText = sql
-            Num = Cmd.ExecuteNonQuery
-            Conn.Close() : Cmd.Dispose() : Conn.Dispose()
+            Using Conn As System.Data.SQLite.SQLiteConnection = New System.Data.SQLite.SQLiteConnection
+                Dim Cmd As New System.Data.SQLite.SQLiteCommand
+                Conn.ConnectionString = ConnectionString
+                Conn.Open() : Cmd = Conn.CreateCommand
+                Cmd.CommandText = sql
+                Num = Cmd.ExecuteNonQuery
+                Conn.Close() : Cmd.Dispose()
+            End Using
         Catch ER As Exception
             writeErrlog(language.GetString("clsdb_str4") & ER.ToString & sql)
         End Try
-        Return 1
+        Return Num
     End Function
     Public Shared Sub alert(ByVal str As String)
         MessageBox.Show(str, language.GetString("frmdef_str2"), MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -398,7 +407,8 @@ Public Class clsDb
             zh = HttpUtility.UrlEncode(zh, System.Text.Encoding.GetEncoding("gb2312"))
             mm = HttpUtility.UrlEncode(mm, System.Text.Encoding.GetEncoding("gb2312"))
             strurl = http & wz.ToLower.Replace("http://", "") & "/F12300_JZ/txtb.aspx"
-            strParm = "zh=" & zh & "&mm=" & mm & "&txid=" & wlid & "&jlsj=" & jlsj & "&rq=" & rq & "&kssj=" & kssj & "&jssj=" & jssj & "&nn=" & nn & "&lx=" & lx & "&strMy=" & strMy & "&mx=" & mx & "&status=" & status & "&jgsj=" & jgsj & ""
+            Dim enc = Function(v As String) HttpUtility.UrlEncode(v, System.Text.Encoding.GetEncoding("gb2312"))
+            strParm = "zh=" & zh & "&mm=" & mm & "&txid=" & enc(wlid) & "&jlsj=" & enc(jlsj) & "&rq=" & enc(rq) & "&kssj=" & enc(kssj) & "&jssj=" & enc(jssj) & "&nn=" & nn & "&lx=" & enc(lx) & "&strMy=" & enc(strMy) & "&mx=" & enc(mx) & "&status=" & enc(status) & "&jgsj=" & enc(jgsj) & ""
             encoding = System.Text.Encoding.GetEncoding("gb2312")
             Dim postData As Byte() = encoding.GetBytes(strParm)
             Dim request As System.Net.HttpWebRequest = System.Net.WebRequest.Create(strurl)
@@ -503,6 +513,8 @@ Public Class clsDb
         If ow <= towidth And oh <= toheight Then
             towidth = ow
             toheight = oh
+            real_width = towidth
+            real_height = toheight
             originalImage.Dispose()
             Rename(originalImagePath, thumbnailPath)
             Exit Sub
@@ -640,10 +652,10 @@ Public Class clsDb
                     s = s & Chr(CInt(strResult(i)))
                 Next
 
-                Up_wj = s
+                Return s
 
             Catch ex As Exception
-                Up_wj = ex.Message
+                Return ex.Message
             End Try
         End If
         Return ""
@@ -652,17 +664,16 @@ Public Class clsDb
 
         Try
             Dim webre As System.Net.WebRequest = System.Net.WebRequest.Create(url)
-            Dim wr As System.Net.WebResponse = webre.GetResponse()
-            Dim netImg As System.IO.Stream = wr.GetResponseStream()
-            Dim FileSize As Long = wr.ContentLength
-            Dim readImg As New System.IO.BinaryReader(netImg)
+            Using wr As System.Net.WebResponse = webre.GetResponse()
+                Dim netImg As System.IO.Stream = wr.GetResponseStream()
+                Dim readImg As New System.IO.BinaryReader(netImg)
 
-            Dim fs As System.IO.FileStream = System.IO.File.Create(server_path)
-
-            fs.Write(readImg.ReadBytes(CInt(FileSize)), 0, CInt(FileSize))
-            hq_img = "1"
-            readImg.Close()
-            fs.Close()
+                Using fs As System.IO.FileStream = System.IO.File.Create(server_path)
+                    readImg.BaseStream.CopyTo(fs)
+                End Using
+                hq_img = "1"
+                readImg.Close()
+            End Using
         Catch ex As Exception
             hq_img = "0"
         End Try
@@ -713,6 +724,7 @@ Public Class clsDb
             End Using
             Dim newpath As [String] = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(path), "new_" & System.IO.Path.GetFileName(path))
             target.Save(newpath, Imaging.ImageFormat.Jpeg)
+            target.Dispose()
         End Using
         If IO.File.Exists(filename) Then
             Try
@@ -721,7 +733,7 @@ Public Class clsDb
                 MessageBox.Show(language.GetString("listfj_str2"))
             End Try
             Try
-                Rename("file/new_" & System.IO.Path.GetFileName(path), filename)
+                Rename(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(path), "new_" & System.IO.Path.GetFileName(path)), filename)
             Catch ex As Exception
                 MessageBox.Show(language.GetString("clsdb_str1") & ex.Message)
             End Try
@@ -837,9 +849,9 @@ Public Class clsDb
                     s = s & Chr(CInt(strResult(i)))
                 Next
 
-                Up_yjfk_wj = s
+                Return s
             Catch ex As Exception
-                Up_yjfk_wj = ex.Message
+                Return ex.Message
             End Try
         End If
         Return ""

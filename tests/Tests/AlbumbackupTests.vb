@@ -151,4 +151,18 @@ Public Class AlbumbackupTests
         Assert.Equal("", window.Label2.Text)
         Assert.Equal(Albumbackup.My.Resources._0.GetPixel(8, 8), picture())
     End Sub
+
+    <Fact>
+    Public Sub ImageRepair_OutsideTheFileFolder_KeepsTheImageInPlace()
+        Dim picture As String = Path.Combine(FreshDatabase(), "IMG_0001.jpg")
+        Using image As New Bitmap(8, 8)
+            image.Save(picture, Imaging.ImageFormat.Jpeg)
+        End Using
+        Using boxes As New MessageBoxes
+            clsDb.cltp(picture)
+            Assert.Empty(boxes.Texts)
+        End Using
+        Assert.True(File.Exists(picture))
+        Assert.False(File.Exists(Path.Combine(Path.GetDirectoryName(picture), "new_IMG_0001.jpg")))
+    End Sub
 End Class
