@@ -10,7 +10,9 @@ Public Class update
 
         Dim buffer As Byte()
         Dim tmp_hr As HttpWebRequest
-        Dim tmp_rp As HttpWebResponse
+        Dim tmp_rp As HttpWebResponse = Nothing
+        Dim DataStream As Stream = Nothing
+        Dim FileStream As Stream = Nothing
 
         Try
 
@@ -25,8 +27,8 @@ Public Class update
                 Prog.Maximum = CInt(fileSize)
             End If
 
-            Dim DataStream As Stream = tmp_rp.GetResponseStream()
-            Dim FileStream As Stream = New FileStream(Filename, FileMode.Create)
+            DataStream = tmp_rp.GetResponseStream()
+            FileStream = New FileStream(Filename, FileMode.Create)
             Dim lFilebyWrite As Long = 0
             buffer = New Byte(1024) {}
             Dim lReadbyte As Integer = DataStream.Read(buffer, 0, buffer.Length)
@@ -46,6 +48,9 @@ Public Class update
             Return "1"
 
         Catch ex As Exception
+            If FileStream IsNot Nothing Then FileStream.Close()
+            If DataStream IsNot Nothing Then DataStream.Close()
+            If tmp_rp IsNot Nothing Then tmp_rp.Close()
             Return ex.ToString()
         Finally
             Beep()

@@ -33,7 +33,7 @@ Public Class Form1
     Dim Tasks_fswj As New TasksClass_Server
     Dim Reader As SQLiteDataReader
     Dim listwym As String = ""
-    Dim selectedIndex As Integer ' 当前选中的索引
+    Dim selectedIndex As Integer = -1 ' 当前选中的索引
     Dim isTest As String = "-1"
     Dim help As New help
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -182,26 +182,29 @@ Public Class Form1
 
 
         Reader = clsDb.ExecuteReader(sql)
-        Do While Reader.Read
-            ' The text and the image key are both the device's wym. The delete button reads
-            ' ImageKey, while the history and status views read SubItems(0), so the two must stay
-            ' equal.
-            Dim itm As New ListViewItem(Reader("wym").ToString, Reader("wym").ToString)
-            itm.SubItems.Add(Reader("name").ToString)
-            ' Only the date part of sj is shown. CDate throws on text that is not a date.
-            Dim strDate As String = CDate(Reader("sj").ToString).ToString("yyyy-MM-dd")
-            itm.SubItems.Add(strDate)
-            itm.SubItems.Add(Reader("zpsl").ToString)
-            itm.SubItems.Add(Reader("spsl").ToString)
-            ' The total is photos plus videos from the history row, so 120 and 8 give 128. CLng
-            ' throws if either column is empty.
-            Dim zsl As Long = CLng(Reader("zpsl").ToString)
-            zsl += CLng(Reader("spsl").ToString)
-            itm.SubItems.Add(zsl)
+        Try
+            Do While Reader.Read
+                ' The text and the image key are both the device's wym. The delete button reads
+                ' ImageKey, while the history and status views read SubItems(0), so the two must stay
+                ' equal.
+                Dim itm As New ListViewItem(Reader("wym").ToString, Reader("wym").ToString)
+                itm.SubItems.Add(Reader("name").ToString)
+                ' Only the date part of sj is shown. CDate throws on text that is not a date.
+                Dim strDate As String = CDate(Reader("sj").ToString).ToString("yyyy-MM-dd")
+                itm.SubItems.Add(strDate)
+                itm.SubItems.Add(Reader("zpsl").ToString)
+                itm.SubItems.Add(Reader("spsl").ToString)
+                ' The total is photos plus videos from the history row, so 120 and 8 give 128. CLng
+                ' throws if either column is empty.
+                Dim zsl As Long = CLng(Reader("zpsl").ToString)
+                zsl += CLng(Reader("spsl").ToString)
+                itm.SubItems.Add(zsl)
 
-            lvwTx.Items.Add(itm)
-        Loop
-        Reader.Close()
+                lvwTx.Items.Add(itm)
+            Loop
+        Finally
+            Reader.Close()
+        End Try
 
         zstj()
     End Sub
@@ -249,8 +252,8 @@ Public Class Form1
                 itm.ForeColor = Color.Green '设置字体颜色
             End If
         Next
-        ' Only a saved index above 0 is reapplied. Index 0 leaves the rebuilt list unselected.
-        If selectedIndex > 0 Then
+        ' A saved index is reapplied; before the first selection it is -1 and nothing is selected.
+        If selectedIndex >= 0 Then
             ' 设置新的选中项
             SelectListViewItem(selectedIndex)
         End If
@@ -331,7 +334,7 @@ Public Class Form1
             End If
 
         Catch ex As Exception
-            MessageBox.Show("error")
+            MessageBox.Show("error" & vbCrLf & ex.Message)
         End Try
     End Sub
 

@@ -18,7 +18,7 @@ Public Class TasksClass_up
                 Svc.Url = GlobalVariables.http + GlobalHy.hy.wz + "/F12300_JZ/albumbackup_CheckVer.asmx?wsdl"
             End If
             strReturn = Svc.Check_Ver(pasw)
-            If Not strReturn Is Nothing And Not strReturn = "" And IsNumeric(strReturn.Trim) Then
+            If Not strReturn Is Nothing AndAlso Not strReturn = "" AndAlso IsNumeric(strReturn.Trim) Then
                 NewVer = strReturn.Trim
 
                 If myVer < NewVer Then

@@ -38,25 +38,29 @@ Public Class TasksClass_fswj
         Try
             client.Connect(serverIP, serverPort_wj)
         Catch ex As Exception
+            client.Close()
             RaiseEvent GlobalVariableChanged("0")
             Exit Sub
         End Try
 
         Dim stream As NetworkStream = client.GetStream()
 
-        Using fileStream As FileStream = File.OpenRead(filePath)
-            Dim buffer As Byte() = New Byte(8192) {}
-            Dim bytesRead As Integer
-            Do
-                bytesRead = fileStream.Read(buffer, 0, buffer.Length)
-                If bytesRead > 0 Then
-                    stream.Write(buffer, 0, bytesRead)
-                End If
-            Loop While bytesRead > 0
+        Try
+            Using fileStream As FileStream = File.OpenRead(filePath)
+                Dim buffer As Byte() = New Byte(8192) {}
+                Dim bytesRead As Integer
+                Do
+                    bytesRead = fileStream.Read(buffer, 0, buffer.Length)
+                    If bytesRead > 0 Then
+                        stream.Write(buffer, 0, bytesRead)
+                    End If
+                Loop While bytesRead > 0
 
-        End Using
-        stream.Close()
-        client.Close()
+            End Using
+        Finally
+            stream.Close()
+            client.Close()
+        End Try
         RaiseEvent GlobalVariableChanged("0")
     End Sub
 
@@ -79,10 +83,13 @@ Public Class TasksClass_fswj
 
         Dim message As String = "1," + wjmc + "," + sl + "," + lx + "," + size + "," + size2
         Dim bytes As Byte() = Encoding.UTF8.GetBytes(message)
-        stream.Write(bytes, 0, bytes.Length)
-        clsDb.log_sc("开始传送单个文件名 发送消息" + message)
-        stream.Close()
-        client.Close()
+        Try
+            stream.Write(bytes, 0, bytes.Length)
+            clsDb.log_sc("开始传送单个文件名 发送消息" + message)
+        Finally
+            stream.Close()
+            client.Close()
+        End Try
         clsDb.log_sc("开始传送单个文件,发送消息结束")
     End Sub
 

@@ -28,10 +28,13 @@ Public Class TasksClass_sql
         mycn.Open()
         mycm = mycn.CreateCommand
         mycm.CommandText = sql
-        mycm.ExecuteNonQuery()
-        mycn.Close()
-        mycm.Dispose()
-        mycn.Dispose()
+        Try
+            mycm.ExecuteNonQuery()
+        Finally
+            mycn.Close()
+            mycm.Dispose()
+            mycn.Dispose()
+        End Try
     End Sub
 
 End Class

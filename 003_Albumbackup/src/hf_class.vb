@@ -222,20 +222,22 @@ Public Class hf_class
         End If
         real_width = new_width
         real_height = new_height
-        Dim thumbnailImage As Image = New Bitmap(new_width, new_height)
-        Dim g As Graphics = Graphics.FromImage(thumbnailImage)
-        g.InterpolationMode = Drawing2D.InterpolationMode.High
-        g.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
-        g.Clear(Color.Transparent)
-        g.DrawImage(originalImage, New Rectangle(0, 0, new_width, new_height), New Rectangle(at_x, at_y, o_width, o_height), GraphicsUnit.Pixel)
+        Dim thumbnailImage As Image = Nothing
+        Dim g As Graphics = Nothing
         Try
+            thumbnailImage = New Bitmap(new_width, new_height)
+            g = Graphics.FromImage(thumbnailImage)
+            g.InterpolationMode = Drawing2D.InterpolationMode.High
+            g.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
+            g.Clear(Color.Transparent)
+            g.DrawImage(originalImage, New Rectangle(0, 0, new_width, new_height), New Rectangle(at_x, at_y, o_width, o_height), GraphicsUnit.Pixel)
             thumbnailImage.Save(thumbnailPath, System.Drawing.Imaging.ImageFormat.Jpeg)
         Catch ex As System.Exception
             Throw ex
         Finally
             originalImage.Dispose()
-            thumbnailImage.Dispose()
-            g.Dispose()
+            If thumbnailImage IsNot Nothing Then thumbnailImage.Dispose()
+            If g IsNot Nothing Then g.Dispose()
         End Try
     End Sub
 
@@ -845,6 +847,9 @@ Public Class hf_class
         ' 将IP地址按点分隔成四个部分
         Dim parts1() As String = ip1.Split(".")
         Dim parts2() As String = ip2.Split(".")
+        If parts1.Length < 3 Or parts2.Length < 3 Then
+            Return False
+        End If
 
         ' 检查前三段是否相同
         For i As Integer = 0 To 2

@@ -131,6 +131,7 @@ Public Class Form1
         Try
             Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
+            cn.Close()
             MessageBox.Show(language.GetString("String9") & vbCrLf & ex.ToString, language.GetString("String2"), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Function
         Finally
