@@ -530,20 +530,22 @@ Public Class clsDb
         End If
         real_width = towidth
         real_height = toheight
-        Dim bitmap As Image = New Bitmap(towidth, toheight)
-        Dim g As Graphics = Graphics.FromImage(bitmap)
-        g.InterpolationMode = InterpolationMode.High
-        g.SmoothingMode = SmoothingMode.HighQuality
-        g.Clear(Color.Transparent)
-        g.DrawImage(originalImage, New Rectangle(0, 0, towidth, toheight), New Rectangle(x, y, ow, oh), GraphicsUnit.Pixel)
+        Dim bitmap As Image = Nothing
+        Dim g As Graphics = Nothing
         Try
+            bitmap = New Bitmap(towidth, toheight)
+            g = Graphics.FromImage(bitmap)
+            g.InterpolationMode = InterpolationMode.High
+            g.SmoothingMode = SmoothingMode.HighQuality
+            g.Clear(Color.Transparent)
+            g.DrawImage(originalImage, New Rectangle(0, 0, towidth, toheight), New Rectangle(x, y, ow, oh), GraphicsUnit.Pixel)
             bitmap.Save(thumbnailPath, Imaging.ImageFormat.Jpeg)
         Catch ex As Exception
             Throw ex
         Finally
             originalImage.Dispose()
-            bitmap.Dispose()
-            g.Dispose()
+            If bitmap IsNot Nothing Then bitmap.Dispose()
+            If g IsNot Nothing Then g.Dispose()
         End Try
     End Sub
 
@@ -584,22 +586,24 @@ Public Class clsDb
             toheight = oh
             towidth = ow
         End If
-        Dim bitmap As Image = New Bitmap(towidth, toheight)
-        Dim g As Graphics = Graphics.FromImage(bitmap)
-        g.InterpolationMode = InterpolationMode.High
-        g.SmoothingMode = SmoothingMode.HighQuality
-        g.Clear(Color.Transparent)
-        g.DrawImage(originalImage, New Rectangle(0, 0, towidth, toheight), New Rectangle(x, y, ow, oh), GraphicsUnit.Pixel)
+        Dim bitmap As Image = Nothing
+        Dim g As Graphics = Nothing
 
         Try
+            bitmap = New Bitmap(towidth, toheight)
+            g = Graphics.FromImage(bitmap)
+            g.InterpolationMode = InterpolationMode.High
+            g.SmoothingMode = SmoothingMode.HighQuality
+            g.Clear(Color.Transparent)
+            g.DrawImage(originalImage, New Rectangle(0, 0, towidth, toheight), New Rectangle(x, y, ow, oh), GraphicsUnit.Pixel)
             bitmap.Save(thumbnailPath, Imaging.ImageFormat.Jpeg)
         Catch ex As Exception
             MsgBox(ex.ToString)
             Throw ex
         Finally
             originalImage.Dispose()
-            bitmap.Dispose()
-            g.Dispose()
+            If bitmap IsNot Nothing Then bitmap.Dispose()
+            If g IsNot Nothing Then g.Dispose()
         End Try
     End Sub
 
