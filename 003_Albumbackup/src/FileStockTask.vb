@@ -44,9 +44,6 @@ Public Class FileStockTask
             Dim remoteIpString As String = remoteIp.ToString()
             log_sc("1.Connected from: " & remoteIpString)
 
-            Dim ip_string As String = ""
-            ip_string = remoteIpString
-
             Dim stream As NetworkStream = client.GetStream()
             Dim data As Byte() = New [Byte](10 * 1024 * 5) {}
             Dim bytesRead As Int32
@@ -89,39 +86,37 @@ Public Class FileStockTask
             array_md5 = Split(str_md5, ",")
             If array_md5(0) = "2" And array_md5.Count = 9 Then
                 Dim shijian_md5 = array_md5(1)
-                Dim name As String = array_md5(2)
-                Dim port_str As String = array_md5(3)
 
                 '验证MD5值
-                Dim ddssjjcsj As String = sjjc_md5(pass & remoteIpString)
-                If (ddssjjcsj = shijian_md5) Then
+                Dim jmmc As String = sjjc_md5(pass & remoteIpString)
+                If (jmmc = shijian_md5) Then
                     '计算成功
-                    If ip_string <> hy.ip Then
+                    If remoteIpString <> hy.ip Then
 
                         If getwym(remoteIpString) = "" Then
                             '添加到主机列表
                             AddOrUpdateHost(array_md5(2), remoteIpString, Convert.ToInt32(array_md5(3)), array_md5(4), array_md5(5), array_md5(7), array_md5(8))
-                            Dim 端口号str As String = getwddk(array_md5(4))
-                            Dim 端口号fswj As String = getwddk_cswj(array_md5(4))
-                            qd_server(端口号str, remoteIpString)
-                            fswj_server(端口号fswj, remoteIpString)
+                            Dim wddk As Integer = getwddk(array_md5(4))
+                            Dim wddk_cswj As Integer = getwddk_cswj(array_md5(4))
+                            qd_server(wddk, remoteIpString)
+                            fswj_server(wddk_cswj, remoteIpString)
                             TasksClass_fswj.fsxx(array_md5(4), 0, Form_new)
                             Form_new.list()
                         Else
                             ' 更新主机列表信息
                             '添加到主机列表
                             AddOrUpdateHost(array_md5(2), remoteIpString, Convert.ToInt32(array_md5(3)), array_md5(4), array_md5(5), array_md5(7), array_md5(8))
-                            Dim qdServerTask As Integer = getwddk(array_md5(4))
-                            Dim serverTask As Integer = getwddk_cswj(array_md5(4))
-                            If qdServerTask > 0 Then
-                                If IsPortInUse(qdServerTask) = False Then
-                                    qd_server(qdServerTask, remoteIpString)
+                            Dim wddk As Integer = getwddk(array_md5(4))
+                            Dim wddk_cswj As Integer = getwddk_cswj(array_md5(4))
+                            If wddk > 0 Then
+                                If IsPortInUse(wddk) = False Then
+                                    qd_server(wddk, remoteIpString)
                                 End If
                             End If
 
-                            If serverTask > 0 Then
-                                If IsPortInUse(serverTask) = False Then
-                                    fswj_server(serverTask, remoteIpString)
+                            If wddk_cswj > 0 Then
+                                If IsPortInUse(wddk_cswj) = False Then
+                                    fswj_server(wddk_cswj, remoteIpString)
                                 End If
                             End If
                             Form_new.list()

@@ -38,11 +38,11 @@ Public Class udp_TasksClass
                 If jmmc = message_array(1) And Globalsblist.issblist(message_array(4)) Then
 
                     If Not remoteEndPoint.Address.ToString = GlobalHy.hy.ip Then
-                        Dim sbskym As String = GlobalVariables.getwym(remoteEndPoint.Address.ToString)
-                        If sbskym = "" Then
+                        Dim wym As String = GlobalVariables.getwym(remoteEndPoint.Address.ToString)
+                        If wym = "" Then
                             GlobalVariables.AddOrUpdateHost(message_array(2), remoteEndPoint.Address.ToString, Convert.ToInt32(message_array(3)), message_array(4), message_array(5), message_array(7), message_array(8))
-                            Dim wddk As String = GlobalVariables.getwddk(message_array(4))
-                            Dim wddk_cswj As String = GlobalVariables.getwddk_cswj(message_array(4))
+                            Dim wddk As Integer = GlobalVariables.getwddk(message_array(4))
+                            Dim wddk_cswj As Integer = GlobalVariables.getwddk_cswj(message_array(4))
                             qd_server(wddk, remoteEndPoint.Address.ToString)
                             fswj_server(wddk_cswj, remoteEndPoint.Address.ToString)
                             TasksClass_fswj.fsxx(message_array(4), 0, Me.Form_new)     '推出注册消息
