@@ -281,10 +281,8 @@ Public Class Form1
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim Files As New FolderBrowserDialog
         Files.Description = Global_language.language.GetString("form_a13")
-        Dim reslu As DialogResult = Files.ShowDialog() '选择保存文件的文件夹
-        If reslu = Windows.Forms.DialogResult.OK Then
-            Dim jHDPath As String = Files.SelectedPath
-            setml(jHDPath)
+        If Files.ShowDialog() = Windows.Forms.DialogResult.OK Then '选择保存文件的文件夹
+            setml(Files.SelectedPath)
             Label1.Text = Global_language.language.GetString("form_a14") & ":" & currentDirectory
         End If
 
@@ -345,31 +343,26 @@ Public Class Form1
     Function hqip() As String
         Dim hostName As String = Dns.GetHostName()
         Dim hostEntry As IPHostEntry = Dns.GetHostEntry(hostName)
-        Dim thisip As String
-        thisip = System.Environment.MachineName
 
         For Each ipAddress As IPAddress In hostEntry.AddressList
             If ipAddress.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
-                Dim ipAddresss As IPAddress = ipAddress
-                If ipAddresss.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
-                    Dim bytes As Byte() = ipAddresss.GetAddressBytes()
-                    Dim privateAddress As New IPAddress(bytes)
-                    If IsPrivateIPAddress(ipAddresss) Then
+                If ipAddress.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
+                    If IsPrivateIPAddress(ipAddress) Then
                         ' Up to three private IPv4 addresses fill wdip, wdip1 and wdip2 in adapter
                         ' order. A field already set is never overwritten, so repeat calls add
                         ' nothing once all three are set.
                         If String.IsNullOrEmpty(wdip) Then
-                            wdip = ipAddresss.ToString
+                            wdip = ipAddress.ToString
                         Else
                             If String.IsNullOrEmpty(wdip1) Then
-                                wdip1 = ipAddresss.ToString
+                                wdip1 = ipAddress.ToString
                             Else
                                 If String.IsNullOrEmpty(wdip2) Then
-                                    wdip2 = ipAddresss.ToString
+                                    wdip2 = ipAddress.ToString
                                 Else
                                     ' A fourth private address is returned instead of stored.
                                     ' Otherwise the result is the empty string.
-                                    Return privateAddress.ToString
+                                    Return ipAddress.ToString
                                 End If
                             End If
                         End If

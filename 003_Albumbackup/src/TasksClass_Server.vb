@@ -13,7 +13,6 @@ Public Class TasksClass_Server
 
 
     Public filePath As String
-    Private serverIP As String
     Public serverPort_wj As Integer
     Public port As Integer
     Public wjmc As String
@@ -54,7 +53,6 @@ Public Class TasksClass_Server
             Dim clientIPString As String = clientIPAddress.ToString()
             clsDb.log_sc("a连接来自IP: " & clientIPString)
 
-            serverIP = clientIPString
             If clientIPString.IndexOf("127.0.0.1") > -1 Then
                 clsDb.log_sc("A.由于是本地127.0.0.1，执行退出此次循环")
                 client.Close()
@@ -97,7 +95,7 @@ Public Class TasksClass_Server
                         serverPort_wj = receivedMessage_array(2)
                         Dim wjml As String
                         Dim jcml As String
-                        If CType(receivedMessage_array(0), Double) = 2 Then
+                        If receivedMessage_array(0) = "2" Then
                             jcml = "temp" & IO.Path.DirectorySeparatorChar
                         Else
                             jcml = "file" & IO.Path.DirectorySeparatorChar
@@ -148,7 +146,7 @@ Public Class TasksClass_Server
     End Sub
 
     Private Sub TimerCallback(ByVal state As Object)
-        clsDb.log_sc("3.定时器触发：" + CType(DateTime.Now, String))
+        clsDb.log_sc("3.定时器触发：" & DateTime.Now)
         If GlobalVariables.getwym(ipbs) = "" Then
             clsDb.log_sc("4.定时器触发，关闭")
             StopThread = False

@@ -96,7 +96,6 @@ Public Class TasksClass_fswj
     Public Shared Sub fsxx(ByVal wym As String, ByVal lx As String, ByVal Form_new As Form1)
         '更新用户列表
         Dim ip As String = GlobalVariables.getip(wym)
-        Dim mc As String = GlobalVariables.getname(wym)
         Dim port As String = Globalsblist.getport(wym)
 
         Dim message As String
@@ -120,8 +119,6 @@ Public Class TasksClass_fswj
         Dim wddk As String = GlobalVariables.getwddk(wym)
         Dim wddk_cswj As String = GlobalVariables.getwddk_cswj(wym)
         Dim stream As NetworkStream = client.GetStream()
-
-        Dim macname As String = System.Environment.MachineName
 
         Dim ipwd As String = ""
         If hf_class.AreFirstThreeOctetsEqual(ip, GlobalPort.wdip) Then
@@ -166,7 +163,6 @@ Public Class TasksClass_fswj
 
 
     Public Shared Sub fsxx_message(ByVal fsip As String, ByVal message As String)
-        Dim macname As String = System.Environment.MachineName
         Dim dfdk As Integer = GlobalVariables.getdfdk(fsip)
         clsDb.log_sc("A开始推送下载文件消息请求 fsip=" + fsip + "  dfdk=" & dfdk & "  " + message)
 
@@ -209,9 +205,6 @@ Public Class TasksClass_fswj
             Exit Sub
         End Try
         Dim stream As NetworkStream = client.GetStream()
-
-
-        Dim macname As String = System.Environment.MachineName
 
         Dim bytes As Byte() = Encoding.UTF8.GetBytes(message)
         stream.Write(bytes, 0, bytes.Length)

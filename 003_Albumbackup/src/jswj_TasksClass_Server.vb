@@ -554,9 +554,8 @@ Public Class jswj_TasksClass_Server
             Form_new.list2()
             Dim issuccess As Boolean = MergeFiles_for(wjmc_path, path & wjmc, sl)
             If issuccess Then
-                Dim folderPath As String = wjmc_path
-                If System.IO.Directory.Exists(folderPath) Then
-                    System.IO.Directory.Delete(folderPath, True)
+                If System.IO.Directory.Exists(wjmc_path) Then
+                    System.IO.Directory.Delete(wjmc_path, True)
                 End If
             End If
             setzpsl(wym)
@@ -639,11 +638,10 @@ Public Class jswj_TasksClass_Server
     End Sub
     Private Sub ReceiveFile(ByVal stream As NetworkStream, ByVal wjmc_path As String)
         Dim fileStream As FileStream = Nothing
-        Dim savePath As String = wjmc_path
         log_sc("创建文件流并接收文件")
         Try
             ' 创建文件流并接收文件
-            fileStream = New FileStream(savePath, FileMode.Create, FileAccess.Write)
+            fileStream = New FileStream(wjmc_path, FileMode.Create, FileAccess.Write)
 
             Dim buffer(8192) As Byte
             Dim bytesRead As Integer
@@ -704,7 +702,6 @@ Public Class jswj_TasksClass_Server
     End Function
     '接收分割文件
     Private Sub jswj_fgwj(path_wjmc As String)
-        Dim t_path As String = "temp\"
         Dim listener As New TcpListener(System.Net.IPAddress.Any, Me.serverPort_wj)
         listener.Start()
         Dim client As TcpClient = listener.AcceptTcpClient()

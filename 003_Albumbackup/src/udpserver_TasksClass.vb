@@ -13,21 +13,18 @@ Public Class udpserver_TasksClass
         ' addresses sends one packet per address.
         For Each address In hostEntry.AddressList
             If address.AddressFamily = AddressFamily.InterNetwork Then
-                ' Store the local IP address
-                Dim localIPAddress As IPAddress = address
-
                 ' Broadcast the local IP address
-                If localIPAddress.AddressFamily = AddressFamily.InterNetwork Then
-                    Dim localAddressBytes As Byte() = localIPAddress.GetAddressBytes()
+                If address.AddressFamily = AddressFamily.InterNetwork Then
+                    Dim localAddressBytes As Byte() = address.GetAddressBytes()
 
                     ' Replace the last octet with 255 to target all IP addresses in the subnet
                     localAddressBytes(localAddressBytes.Length - 1) = 255
 
                     Dim broadcastAddress1 As New IPAddress(localAddressBytes)
-                    If IsPrivateIPAddress(localIPAddress) Then
+                    If IsPrivateIPAddress(address) Then
                         clsDb.log_sc("发送广播 This is a private IP address." & broadcastAddress1.ToString)
-                        GlobalHy.setip(localIPAddress.ToString)
-                        fs(broadcastAddress1, localIPAddress.ToString)
+                        GlobalHy.setip(address.ToString)
+                        fs(broadcastAddress1, address.ToString)
                     Else
                         clsDb.log_sc("This is a public IP address.")
                     End If

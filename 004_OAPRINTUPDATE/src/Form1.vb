@@ -7,7 +7,6 @@ Public Class Form1
     Private sql As String
     Private reader As System.Data.OleDb.OleDbDataReader
     Private myver As Integer
-    Private aaaa As String
  
     Public Overloads Shared Sub Main()
         Application.Run(My.Forms.Form1)
