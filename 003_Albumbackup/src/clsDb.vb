@@ -20,7 +20,7 @@ Public Class clsDb
     Public Const SND_FILENAME As Integer = &H20000
     Public Const SND_RESOURCE As Integer = &H40004
     Public Shared Sub PlaySoundFile(ByVal filename As String)
-        PlaySound(filename, 0, &H20001)
+        PlaySound(filename, 0, SND_FILENAME Or SND_ASYNC)
     End Sub
 
 #Region "声明数据库连接串"
@@ -76,9 +76,8 @@ Public Class clsDb
         Dim bx As New DataTable
         dapter.Fill(bx)
         dapter.Dispose() : Conn.Dispose()
-        Dim tmp As DataTable = bx
         bx.Dispose() : dapter.Dispose()
-        Return tmp
+        Return bx
     End Function
 
     Public Shared Function ExecuteNonQuery(ByVal sql As String) As Integer
@@ -138,16 +137,14 @@ Public Class clsDb
     End Sub
 
     Public Shared Function GETMD5(ByVal s As String) As String
-        Dim result As String
         Dim md5 As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
-        Dim upperString As StringBuilder = New StringBuilder(32)
+        Dim hash As StringBuilder = New StringBuilder(32)
         s += "(#$%)"
         Dim data() As Byte = md5.ComputeHash(System.Text.Encoding.GetEncoding("gb2312").GetBytes(s))
         For i As Integer = 0 To data.Length - 1
-            upperString.Append(data(i).ToString("x").PadLeft(2, "0"))
+            hash.Append(data(i).ToString("x").PadLeft(2, "0"))
         Next
-        result = upperString.ToString()
-        Return result
+        Return hash.ToString()
     End Function
     '网络请求
     Public Shared Function postData(strUrl As String, strParm As String) As String
@@ -683,10 +680,8 @@ Public Class clsDb
         End Try
     End Function
     Public Shared Sub jcml(ByVal path As String)
-        Dim nml As String
-        nml = path
-        If System.IO.Directory.Exists(nml) = False Then
-            System.IO.Directory.CreateDirectory(nml)
+        If System.IO.Directory.Exists(path) = False Then
+            System.IO.Directory.CreateDirectory(path)
         End If
     End Sub
 
@@ -720,13 +715,12 @@ Public Class clsDb
 
     End Sub
     Public Shared Sub cltp(ByVal filename As String)
-        Dim path As [String] = filename
-        Using image As New Bitmap(path)
+        Using image As New Bitmap(filename)
             Dim target As New Bitmap(image.Width, image.Height)
             Using g As Graphics = Graphics.FromImage(target)
                 g.DrawImage(image, New Rectangle(0, 0, image.Width, image.Height))
             End Using
-            Dim newpath As [String] = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(path), "new_" & System.IO.Path.GetFileName(path))
+            Dim newpath As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(filename), "new_" & System.IO.Path.GetFileName(filename))
             target.Save(newpath, Imaging.ImageFormat.Jpeg)
             target.Dispose()
         End Using
@@ -737,7 +731,7 @@ Public Class clsDb
                 MessageBox.Show(language.GetString("listfj_str2"))
             End Try
             Try
-                Rename(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(path), "new_" & System.IO.Path.GetFileName(path)), filename)
+                Rename(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(filename), "new_" & System.IO.Path.GetFileName(filename)), filename)
             Catch ex As Exception
                 MessageBox.Show(language.GetString("clsdb_str1") & ex.Message)
             End Try

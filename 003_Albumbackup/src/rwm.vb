@@ -35,9 +35,9 @@ Public Class rwm
       
         ' Field order and the comma separators form the payload the phone app reads; addresses are
         ' joined with ";" so they stay one field.
-        Dim myRURL As String = GlobalPort.sbwym + "," + GlobalPort.name + "," + CStr(GlobalPort.Port) + "," + ipv4 + "," + flagstr
-        Console.WriteLine(myRURL)
-        WritePic(myRURL)
+        Dim payload As String = GlobalPort.sbwym + "," + GlobalPort.name + "," + CStr(GlobalPort.Port) + "," + ipv4 + "," + flagstr
+        Console.WriteLine(payload)
+        WritePic(payload)
 
     End Sub
 

@@ -10,18 +10,17 @@ Public Class yjfk
         ComboBox1.Items.Add(New ComboBoxItem(language.GetString("yjfk_a2"), 1))
         If writelog = 1 Then
             ComboBox1.SelectedIndex = 1
-            Dim day10 As Integer = DateDiff(DateInterval.Minute, writetime, Now)
+            Dim minutes As Integer = DateDiff(DateInterval.Minute, writetime, Now)
             ' Submit stays disabled until more than 10 minutes have passed, and a difference of
             ' exactly 10 still blocks it.
-            If day10 > 10 Then
+            If minutes > 10 Then
                 Button1.Enabled = True
                 Label1.Visible = False
             Else
                 Button1.Enabled = False
                 ' The remaining count replaces "10" in the text, e.g. after 4 minutes the label
                 ' shows 6.
-                Dim asd As String = language.GetString("yjfk_a5").Replace("10", 10 - day10)
-                Label1.Text = asd
+                Label1.Text = language.GetString("yjfk_a5").Replace("10", 10 - minutes)
                 Label1.Visible = True
             End If
         Else
@@ -45,18 +44,18 @@ Public Class yjfk
             clsDb.alert(language.GetString("yjfk_a7"))
             Exit Sub
         End If
-        Dim str0 As String
-        Dim ver_key As String = "0"
+        Dim reply As String
+        Dim lx As String = "0"
         Dim selectedItem As ComboBoxItem = CType(ComboBox1.SelectedItem, ComboBoxItem)
         If selectedItem IsNot Nothing Then
-            ver_key = selectedItem.Value.ToString()
+            lx = selectedItem.Value.ToString()
         End If
         ' The logging flag is cleared before uploading, whatever the upload returns.
         writelog = 0
-        str0 = clsDb.UpLoad_Yjfk(TextBox1.Text & " EMAIL:" & TextBox2.Text, ver_key)
+        reply = clsDb.UpLoad_Yjfk(TextBox1.Text & " EMAIL:" & TextBox2.Text, lx)
         ' An empty reply leaves the window open with the typed text kept.
-        If Not str0 = "" Then
-            clsDb.alert(str0)
+        If Not reply = "" Then
+            clsDb.alert(reply)
             Me.Close()
         End If
     End Sub
@@ -97,14 +96,13 @@ Public Class yjfk
     ''' </summary>
     Private Sub Timer1_Tick(sender As System.Object, e As System.EventArgs) Handles Timer1.Tick
         If writelog = 1 Then
-            Dim day10 As Integer = DateDiff(DateInterval.Minute, writetime, Now)
-            If day10 > 10 Then
+            Dim minutes As Integer = DateDiff(DateInterval.Minute, writetime, Now)
+            If minutes > 10 Then
                 Button1.Enabled = True
                 Label1.Visible = False
             Else
                 Button1.Enabled = False
-                Dim asd As String = language.GetString("yjfk_a5").Replace("10", 10 - day10)
-                Label1.Text = asd
+                Label1.Text = language.GetString("yjfk_a5").Replace("10", 10 - minutes)
                 Label1.Visible = True
             End If
         End If
