@@ -45,7 +45,7 @@ Public Class FileStockTask
             log_sc("1.Connected from: " & remoteIpString)
 
             Dim stream As NetworkStream = client.GetStream()
-            Dim data As Byte() = New [Byte](10 * 1024 * 5) {}
+            Dim data As Byte() = New Byte(10 * 1024 * 5) {}
             Dim bytesRead As Int32
             Dim received As String = ""
 
@@ -69,23 +69,23 @@ Public Class FileStockTask
             client.Close()
 
             '收到注册消息
-            Dim byte_md5 As Byte()
-            Dim str_md5 As String
+            Dim decodedBytes As Byte()
+            Dim decodedString As String
             Try
-                byte_md5 = Convert.FromBase64String(received)
+                decodedBytes = Convert.FromBase64String(received)
 
-                str_md5 = Encoding.UTF8.GetString(byte_md5)
+                decodedString = Encoding.UTF8.GetString(decodedBytes)
             Catch ex As Exception
-                str_md5 = ""
+                decodedString = ""
             End Try
 
-            log_sc(Port & "接收到注册消息" & str_md5 & " remoteIpString=" & remoteIpString)
+            log_sc(Port & "接收到注册消息" & decodedString & " remoteIpString=" & remoteIpString)
 
             '数据内容
-            Dim array_md5() As String
-            array_md5 = Split(str_md5, ",")
-            If array_md5(0) = "2" And array_md5.Count = 9 Then
-                Dim shijian_md5 = array_md5(1)
+            Dim message_array() As String
+            message_array = Split(decodedString, ",")
+            If message_array(0) = "2" And message_array.Count = 9 Then
+                Dim shijian_md5 = message_array(1)
 
                 '验证MD5值
                 Dim jmmc As String = sjjc_md5(pass & remoteIpString)
@@ -95,19 +95,19 @@ Public Class FileStockTask
 
                         If getwym(remoteIpString) = "" Then
                             '添加到主机列表
-                            AddOrUpdateHost(array_md5(2), remoteIpString, Convert.ToInt32(array_md5(3)), array_md5(4), array_md5(5), array_md5(7), array_md5(8))
-                            Dim wddk As Integer = getwddk(array_md5(4))
-                            Dim wddk_cswj As Integer = getwddk_cswj(array_md5(4))
+                            AddOrUpdateHost(message_array(2), remoteIpString, Convert.ToInt32(message_array(3)), message_array(4), message_array(5), message_array(7), message_array(8))
+                            Dim wddk As Integer = getwddk(message_array(4))
+                            Dim wddk_cswj As Integer = getwddk_cswj(message_array(4))
                             qd_server(wddk, remoteIpString)
                             fswj_server(wddk_cswj, remoteIpString)
-                            TasksClass_fswj.fsxx(array_md5(4), 0, Form_new)
+                            TasksClass_fswj.fsxx(message_array(4), 0, Form_new)
                             Form_new.list()
                         Else
                             ' 更新主机列表信息
                             '添加到主机列表
-                            AddOrUpdateHost(array_md5(2), remoteIpString, Convert.ToInt32(array_md5(3)), array_md5(4), array_md5(5), array_md5(7), array_md5(8))
-                            Dim wddk As Integer = getwddk(array_md5(4))
-                            Dim wddk_cswj As Integer = getwddk_cswj(array_md5(4))
+                            AddOrUpdateHost(message_array(2), remoteIpString, Convert.ToInt32(message_array(3)), message_array(4), message_array(5), message_array(7), message_array(8))
+                            Dim wddk As Integer = getwddk(message_array(4))
+                            Dim wddk_cswj As Integer = getwddk_cswj(message_array(4))
                             If wddk > 0 Then
                                 If IsPortInUse(wddk) = False Then
                                     qd_server(wddk, remoteIpString)
@@ -122,8 +122,8 @@ Public Class FileStockTask
                             Form_new.list()
                         End If
                         'form1  删除无用数据
-                        If array_md5(6) = 0 Then
-                            TasksClass_fswj.fsxx(array_md5(4), 1, Form_new)
+                        If message_array(6) = 0 Then
+                            TasksClass_fswj.fsxx(message_array(4), 1, Form_new)
                         End If
 
                         '循环遍历HostList并输出

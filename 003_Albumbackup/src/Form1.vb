@@ -54,12 +54,12 @@ Public Class Form1
         End If
 
 
-        Dim ParentTask1 As New TasksClass_up
-        ParentTask1.isTest = isTest
-        ParentTask1.myVer = myVer.ToString
+        Dim updateCheck As New TasksClass_up
+        updateCheck.isTest = isTest
+        updateCheck.myVer = myVer.ToString
         ' The update check runs on its own thread so it does not hold up startup.
-        Dim Thread_app1 As New Thread(AddressOf ParentTask1.CheckAndUpdate)
-        Thread_app1.Start()
+        Dim updateThread As New Thread(AddressOf updateCheck.CheckAndUpdate)
+        updateThread.Start()
 
         loadxt()
         Label1.Text = Global_language.language.GetString("form_a1") & ":" & currentDirectory
@@ -110,7 +110,7 @@ Public Class Form1
 
     Sub list()
         If Me.InvokeRequired Then
-            ' list, list2, messasage, formclose and fzsj serve callers on other threads. Invoke
+            ' list, list2, message, formclose and fzsj serve callers on other threads. Invoke
             ' runs the update on the UI thread and waits until it finishes.
             Me.Invoke(New Action(AddressOf list_load))
 
@@ -119,7 +119,7 @@ Public Class Form1
         End If
     End Sub
 
-    Public Sub messasage(ByVal newValue As String, ByVal ii As Integer)
+    Public Sub message(ByVal newValue As String, ByVal ii As Integer)
         If Me.InvokeRequired Then
             Me.Invoke(New Action(Of String, Integer)(AddressOf UpdateUI), newValue, ii)
         Else

@@ -23,7 +23,7 @@ Public Module GlobalPort
     Public writelog As Integer = 0
     Public writetime As Date
     Public Port_xx As Integer = 7080
-    Public iii As Long
+    Public logNumber As Long
     Public crsj As Integer
     Private logWriter As StreamWriter
     Private consoleOut As TextWriter

@@ -157,11 +157,11 @@ Public Module Globalsblist
         Return ""
     End Function
 
-    Public Sub setname(wym As String, dk As String)
+    Public Sub setname(wym As String, name As String)
         Dim host = sbList.FirstOrDefault(Function(h) h.wym = wym)
         If host IsNot Nothing Then
-            host.name = dk
-            Dim sqlstr As String = "update sblist set name='" & SqlText(dk) & "' where wym='" & SqlText(wym) & "'"
+            host.name = name
+            Dim sqlstr As String = "update sblist set name='" & SqlText(name) & "' where wym='" & SqlText(wym) & "'"
             clsDb.ExecuteNonQuery(sqlstr)
         End If
     End Sub

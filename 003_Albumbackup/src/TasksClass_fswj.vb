@@ -107,13 +107,13 @@ Public Class TasksClass_fswj
 
         Try
             client.Connect(ip, port)
-            Form_new.messasage(String.Format(Global_language.language.GetString("task_a1"), Globalsblist.getname(wym)), 0)
+            Form_new.message(String.Format(Global_language.language.GetString("task_a1"), Globalsblist.getname(wym)), 0)
 
         Catch ex As Exception
             client.Close()
             clsDb.log_sc("fsxx_IP消息发送失败fsxx,所以删除IP" + ip)
 
-            Form_new.messasage(String.Format(Global_language.language.GetString("task_a2"), Globalsblist.getname(wym), Globalsblist.getname(wym)), 1)
+            Form_new.message(String.Format(Global_language.language.GetString("task_a2"), Globalsblist.getname(wym), Globalsblist.getname(wym)), 1)
             Exit Sub
         End Try
         Dim wddk As String = GlobalVariables.getwddk(wym)

@@ -119,8 +119,8 @@ Public Class clsDb
     End Function
     Public Shared Sub log_sc(ByVal str As String)
         If GlobalPort.writelog = 1 Then
-            iii += 1
-            str = iii & " : " & Now & " : " & str
+            logNumber += 1
+            str = logNumber & " : " & Now & " : " & str
             Console.WriteLine(str)
             Console.Out.Flush()
         End If
@@ -265,9 +265,7 @@ Public Class clsDb
             reader.Close() : response.Close()
             Return retrunstring
         Catch ex As Exception
-            Dim html = ex.Message
-
-            Return html
+            Return ex.Message
         End Try
     End Function
     Public Shared Function AI_assis(ByVal wz As String, ByVal zh As String, ByVal mm As String, ByVal nn As String, ByVal lb As String) As String
@@ -290,9 +288,7 @@ Public Class clsDb
             reader.Close() : response.Close()
             Return retrunstring
         Catch ex As Exception
-            Dim html = ex.Message
-
-            Return html
+            Return ex.Message
         End Try
     End Function
     Public Shared Sub creatTable()
@@ -645,7 +641,7 @@ Public Class clsDb
             up.WriteTextItem3("wlid", wlid)
             up.WriteFile("File1", wjmc)
             Try
-                Dim strResult As [Byte]()
+                Dim strResult As Byte()
                 strResult = up.UpLoad()
                 Dim s As String = ""
                 Dim i As Long
@@ -839,7 +835,7 @@ Public Class clsDb
             up.WriteTextItem3("yjid", yjid)
             up.WriteFile("File1", wjmc)
             Try
-                Dim strResult As [Byte]()
+                Dim strResult As Byte()
                 strResult = up.UpLoad()
                 Dim s As String = ""
                 Dim i As Long

@@ -11,24 +11,20 @@ Public Class hf_class
         Return JsonConvert.ToString(If(s, ""), "'"c, StringEscapeHandling.EscapeHtml)
     End Function
     Public Shared Function alert(ByVal str As String) As String
-        Dim a As String = "<script language=javascript>alert(" & JsString(str) & ")</script>"
-        Return a
+        Return "<script language=javascript>alert(" & JsString(str) & ")</script>"
     End Function
     Public Shared Function alert_close(ByVal str As String) As String
-        Dim a As String = "<script language=javascript>alert(" & JsString(str) & ");window.close();</script>"
-        Return a
+        Return "<script language=javascript>alert(" & JsString(str) & ");window.close();</script>"
     End Function
     ''' <summary>
     ''' function_name is inserted as-is after the alert, so it must be a complete JavaScript
     ''' statement such as a call.
     ''' </summary>
     Public Shared Function alert_execut_orther_js(ByVal str As String, ByVal function_name As String) As String
-        Dim a As String = "<script language=javascript>alert(" & JsString(str) & ");" & function_name & ";</script>"
-        Return a
+        Return "<script language=javascript>alert(" & JsString(str) & ");" & function_name & ";</script>"
     End Function
     Public Shared Function close() As String
-        Dim a As String = "<script language=javascript>window.close();</script>"
-        Return a
+        Return "<script language=javascript>window.close();</script>"
     End Function
 
     ''' <summary>
@@ -492,15 +488,15 @@ Public Class hf_class
     ''' Characters above code 256 count as two: "ab中" gives 4.
     ''' </summary>
     Public Shared Function LenC(ByVal ps As String) As Integer
-        Dim [cstr] As Integer = 1, [cint] As Integer
-        For [cstr] = 1 To Len(ps)
-            If (AscW(Mid(ps, [cstr], 1)) > 256) Then
-                [cint] = [cint] + 2
+        Dim i As Integer = 1, length As Integer
+        For i = 1 To Len(ps)
+            If (AscW(Mid(ps, i, 1)) > 256) Then
+                length = length + 2
             Else
-                [cint] = [cint] + 1
+                length = length + 1
             End If
         Next
-        Return [cint]
+        Return length
     End Function
 
     ''' <summary>
@@ -602,13 +598,13 @@ Public Class hf_class
 
             ' An empty source writes no parts, so part_0 does not exist, this throws and the
             ' function returns False.
-            Dim text1 As String
-            text1 = Path.Combine(directoryName, $"part_{0}.dat")
-            Dim fileInfo1 As New FileInfo(text1)
+            Dim firstPart As String
+            firstPart = Path.Combine(directoryName, $"part_{0}.dat")
+            Dim fileInfo1 As New FileInfo(firstPart)
             Dim length1 As Long = fileInfo1.Length
 
-            Dim text2 As String = Path.Combine(directoryName, $"part_{partNumber - 1}.dat")
-            Dim fileInfo2 As New FileInfo(text2)
+            Dim lastPart As String = Path.Combine(directoryName, $"part_{partNumber - 1}.dat")
+            Dim fileInfo2 As New FileInfo(lastPart)
             Dim length2 As Long = fileInfo2.Length
 
             Dim wjname As String = directoryName & "\wj.txt"

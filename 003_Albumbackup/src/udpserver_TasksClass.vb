@@ -20,11 +20,11 @@ Public Class udpserver_TasksClass
                     ' Replace the last octet with 255 to target all IP addresses in the subnet
                     localAddressBytes(localAddressBytes.Length - 1) = 255
 
-                    Dim broadcastAddress1 As New IPAddress(localAddressBytes)
+                    Dim broadcastAddress As New IPAddress(localAddressBytes)
                     If IsPrivateIPAddress(address) Then
-                        clsDb.log_sc("发送广播 This is a private IP address." & broadcastAddress1.ToString)
+                        clsDb.log_sc("发送广播 This is a private IP address." & broadcastAddress.ToString)
                         GlobalHy.setip(address.ToString)
-                        fs(broadcastAddress1, address.ToString)
+                        fs(broadcastAddress, address.ToString)
                     Else
                         clsDb.log_sc("This is a public IP address.")
                     End If
@@ -57,7 +57,7 @@ Public Class udpserver_TasksClass
 
         Return False
     End Function
-    Private Sub fs(ipAddress1 As IPAddress, ip As String)
+    Private Sub fs(broadcastAddress As IPAddress, ip As String)
         Dim deviceName As String = Environment.MachineName
         ' message keeps the password, so each packet hashes it with its own address.
         Dim packet As String = hf_class.sjjc_md5(message & ip)
@@ -68,7 +68,7 @@ Public Class udpserver_TasksClass
         ' first.
         Try
             client.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.Broadcast, 1)
-            client.Connect(ipAddress1, serverPort)
+            client.Connect(broadcastAddress, serverPort)
             Dim data As Byte() = Encoding.UTF8.GetBytes(packet)
             client.Send(data, data.Length)
         Finally
