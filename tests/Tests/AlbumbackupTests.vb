@@ -2,7 +2,7 @@ Imports ZXing
 
 Public Class AlbumbackupTests
     <Fact>
-    Public Sub A5_QrCode_DecodesToThePairingPayload()
+    Public Sub QrCode_DecodesToThePairingPayload()
         FreshDatabase()
         loadxt()
         Dim window As New rwm
@@ -15,7 +15,7 @@ Public Class AlbumbackupTests
     End Sub
 
     <Fact>
-    Public Sub A6_ChosenFolder_AndFirstStartSettings_AreKeptForTheNextStart()
+    Public Sub ChosenFolder_AndFirstStartSettings_AreKeptForTheNextStart()
         Dim dir As String = FreshDatabase()
         loadxt()
         Dim code As String = GlobalPort.sbwym
@@ -33,7 +33,7 @@ Public Class AlbumbackupTests
     End Sub
 
     <Fact>
-    Public Sub A8_Rename_IsKeptAndShownInTheTitle()
+    Public Sub Rename_IsKeptAndShownInTheTitle()
         FreshDatabase()
         loadxt()
         Dim window As New mc
@@ -48,7 +48,7 @@ Public Class AlbumbackupTests
     End Sub
 
     <Fact>
-    Public Sub A12_History_ShowsEachRowWithItsTotal_AndTheFolderCounts()
+    Public Sub History_ShowsEachRowWithItsTotal_AndTheFolderCounts()
         Dim dir As String = FreshDatabase()
         loadxt()
         setml(dir)
@@ -68,7 +68,7 @@ Public Class AlbumbackupTests
     End Sub
 
     <Fact>
-    Public Sub A13_Delete_AsksForASelection_AndRemovesThePhone()
+    Public Sub Delete_AsksForASelection_AndRemovesThePhone()
         FreshDatabase()
         loadxt()
         xt_sql("insert into sblist(name,wym,zcsj,lxsj,ip,port) values('Pixel','w1','2026-12-01 10:00:00','2026-12-01 10:00:00','10.77.0.2','7000')")
@@ -87,7 +87,7 @@ Public Class AlbumbackupTests
     End Sub
 
     <Fact>
-    Public Sub A9_APhoneOnNoneOfThePCsNetworks_GetsNoAnswer()
+    Public Sub APhoneOnNoneOfThePCsNetworks_GetsNoAnswer()
         FreshDatabase()
         loadxt()
         Dim phone As New Sockets.TcpListener(IPAddress.Loopback, 0)
@@ -107,7 +107,7 @@ Public Class AlbumbackupTests
     End Sub
 
     <Fact>
-    Public Sub A15_A16_HelpOpensAnewOnceClosed_AboutIsADialog()
+    Public Sub HelpOpensAnewOnceClosed_AboutIsADialog()
         FreshDatabase()
         Dim window As New Form1
         window.ToolStripButton3.PerformClick()
@@ -134,7 +134,7 @@ Public Class AlbumbackupTests
     End Sub
 
     <Fact>
-    Public Sub A18_Timer_ClearsTheStatusAfter3Minutes_AndShowsTheBusyPictureFor30Seconds()
+    Public Sub Timer_ClearsTheStatusAfter3Minutes_AndShowsTheBusyPictureFor30Seconds()
         Dim window As New Form1
         Dim tick As Reflection.MethodInfo = GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Dim picture As Func(Of Color) = Function() CType(window.PictureBox1.Image, Bitmap).GetPixel(8, 8)

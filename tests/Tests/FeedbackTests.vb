@@ -1,6 +1,6 @@
 Public Class FeedbackTests
     <Fact>
-    Public Sub A14_Submit_AnswersEmptyText_BadEmail_AndSends()
+    Public Sub Submit_AnswersEmptyText_BadEmail_AndSends()
         FreshDatabase()
         Using service As New Service("1"), boxes As New MessageBoxes
             service.UseAsProxy()
@@ -20,7 +20,7 @@ Public Class FeedbackTests
     End Sub
 
     <Fact>
-    Public Sub A14_WithTheLogOption_TheLogIsUploadedUnderTheFeedbacksNumber()
+    Public Sub WithTheLogOption_TheLogIsUploadedUnderTheFeedbacksNumber()
         FreshDatabase()
         Using service As New Service("1")
             service.UseAsProxy()

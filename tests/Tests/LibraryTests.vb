@@ -18,7 +18,7 @@ Public Class LibraryTests
     End Function
 
     <Fact>
-    Public Sub L1_MultiPartUpLoad_PostsFieldsAndFile_AndReturnsReply()
+    Public Sub MultiPartUpLoad_PostsFieldsAndFile_AndReturnsReply()
         Dim port As Integer = FreePort()
         Dim received As Task(Of String) = Serve(port, {49, 50, 51})
         Dim file As String = Path.GetTempFileName()
@@ -42,7 +42,7 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub L2_DownFile_SavesWithProgress_AndGivesTheErrorOtherwise()
+    Public Sub DownFile_SavesWithProgress_AndGivesTheErrorOtherwise()
         Dim port As Integer = FreePort()
         Dim content(4999) As Byte
         Call New Random(1).NextBytes(content)

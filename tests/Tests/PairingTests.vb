@@ -14,7 +14,7 @@ Public Class PairingTests
     End Function
 
     <Fact>
-    Public Sub A9_A10_A11_A19_PhonePairsBacksUpAndFetches()
+    Public Sub PhonePairsBacksUpAndFetches()
         Namespaces("down")
         Namespaces("up")
         Dim run As String = "pairing-" & Guid.NewGuid.ToString("N")

@@ -39,7 +39,7 @@ Public Class ServerTests
     End Function
 
     <Fact>
-    Public Sub A10_OfferServer_GoesOnAfterABadName_ASplitFileOver2GB_AndAPushThatIsNotJson()
+    Public Sub OfferServer_GoesOnAfterABadName_ASplitFileOver2GB_AndAPushThatIsNotJson()
         FreshDatabase()
         loadxt()
         GlobalVariables.AddOrUpdateHost_gb("Pixel", "127.0.0.2", 0, "w1", "")
@@ -66,7 +66,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub A11_FileServer_SendsEachFileToThePhoneThatAsked_AndReportsAPhoneItCannotReach()
+    Public Sub FileServer_SendsEachFileToThePhoneThatAsked_AndReportsAPhoneItCannotReach()
         Dim cwd As String = Environment.CurrentDirectory
         Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "files-" & Guid.NewGuid.ToString("N"))).FullName
         Dim server As New TasksClass_Server With {.port = FreePort()}
@@ -98,7 +98,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub A19_Announcement_HashesThePasswordWithEachPacketsOwnAddress()
+    Public Sub Announcement_HashesThePasswordWithEachPacketsOwnAddress()
         Using phone As New UdpClient(New IPEndPoint(IPAddress.Loopback, 7072))
             phone.Client.ReceiveTimeout = 5000
             Dim gb As New udpserver_TasksClass With {.message = "secret", .userwym = "pc1"}

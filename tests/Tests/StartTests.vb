@@ -5,7 +5,7 @@
 ''' </summary>
 Public Class StartTests
     <Fact>
-    Public Sub A1_A2_A4_A7_A17_StartsInTheTray_RefusesASecondCopy_HidesOnClose_OpensTheFolder_AndExits()
+    Public Sub StartsInTheTray_RefusesASecondCopy_HidesOnClose_OpensTheFolder_AndExits()
         Namespaces("down")
         Namespaces("up")
         Dim pc As String = ProgramCopy("start")

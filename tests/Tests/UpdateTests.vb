@@ -10,7 +10,7 @@ Public Class UpdateTests
     End Function
 
     <Fact>
-    Public Sub A3_CheckAtStart_OffersANewerVersion()
+    Public Sub CheckAtStart_OffersANewerVersion()
         FreshDatabase()
         GlobalVariables.jsbmc = "BackupAlbum"
         Using service As New Service("5"), boxes As New MessageBoxes With {.Answer = DialogResult.No}
@@ -24,7 +24,7 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
-    Public Sub U1_Check_WaitsForANewerVersion_AndOtherwiseSaysWhy()
+    Public Sub UpdaterCheck_WaitsForANewerVersion_AndOtherwiseSaysWhy()
         Using newer As New Service("5"), same As New Service("1"), bad As New Service("v2")
             Dim said As String = Updater(newer.Proxy, "1", NewFolder())
             Assert.Contains("WINDOW Update", said)
@@ -36,7 +36,7 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
-    Public Sub U2_Upgrade_ReplacesAlbumbackup_OrLeavesNoPartialFile()
+    Public Sub Upgrade_ReplacesAlbumbackup_OrLeavesNoPartialFile()
         Dim folder As String = NewFolder()
         File.WriteAllText(Path.Combine(folder, "Albumbackup.exe"), "old")
         ' UpdaterHost ends at once when started without arguments, so it stands for the new Albumbackup.exe.
