@@ -34,7 +34,6 @@ Public Class jswj_TasksClass_Server
         Dim m As Integer = 0
         listener = New TcpListener(System.Net.IPAddress.Any, Me.serverPort)
         '3.开启消息侦听
-        Dim ip_c_jl As String
         Try
             listener.Start()
         Catch ex As Exception
@@ -56,7 +55,6 @@ Public Class jswj_TasksClass_Server
             Dim ipAddress As System.Net.IPAddress = ipEndPoint.Address
             Dim clientIP As String = ipAddress.ToString()
             log_sc("2.Connected from: " & clientIP)
-            ip_c_jl = clientIP
             If clientIP.IndexOf("127.0.0.1") > -1 Then
                 m = 1
                 log_sc("由于是本地127.0.0.1，执行退出此次循环")
@@ -185,27 +183,27 @@ Public Class jswj_TasksClass_Server
                 End If
             End If
             If message(0) = "4" And message.Count > 1 Then '4收到对方推送最新文本信息
-                log_sc("4收到对方推送最新文本信息" & ip_c_jl)
-                If yh(ip_c_jl) = True Then
+                log_sc("4收到对方推送最新文本信息" & clientIP)
+                If yh(clientIP) = True Then
                     Dim zfc As String
                     zfc = Mid(receivedMessage, 3)
                     Dim WorkerThread As New Thread(AddressOf jxjson_txt)
-                    Dim args As New ipmessage(ip_c_jl, zfc, 0)
+                    Dim args As New ipmessage(clientIP, zfc, 0)
                     WorkerThread.Start(args)
                 End If
             End If
             If message(0) = "9" Then
-                If yh(ip_c_jl) = True And message.Count > 1 Then
+                If yh(clientIP) = True And message.Count > 1 Then
                     If message(1) = "-1" Then
                     Else
                     End If
                 End If
             End If
             If message(0) = "10" Then
-                If yh(ip_c_jl) = True And message.Count > 1 Then
+                If yh(clientIP) = True And message.Count > 1 Then
                     If Not String.IsNullOrEmpty(message(1)) Then
                         Dim WorkerThread As New Thread(AddressOf send_bqxx_wym)
-                        Dim args As New ipmessage(ip_c_jl, message(1), 0)
+                        Dim args As New ipmessage(clientIP, message(1), 0)
                         WorkerThread.Start(args)
                     End If
                 End If
@@ -572,7 +570,7 @@ Public Class jswj_TasksClass_Server
         Dim threadArgs As WorkerArgs_dwj
         threadArgs = obj
         Dim ip As String = threadArgs.ip
-        Dim s_port As String = threadArgs.serverPort_wj
+        Dim s_port As Integer = threadArgs.serverPort_wj
         Dim message As String = threadArgs.message
         Dim size As Integer = threadArgs.size
         Dim wym As String = threadArgs.wym
