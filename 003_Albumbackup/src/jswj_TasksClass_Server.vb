@@ -20,6 +20,7 @@ Public Class jswj_TasksClass_Server
     Public cswj_status As Integer = 0
     Public StopThread As Boolean = True
     Private Form_new As Form1
+    Private Shared ReadOnly countLock As New Object
     Dim date1 As Date = Now()
     Private timer As Threading.Timer
     Private intervalMilliseconds As Integer = 60000
@@ -841,25 +842,29 @@ Public Class jswj_TasksClass_Server
         Return count
     End Function
     Private Sub setzpsl(wym As String)
-        Dim ssjg As Integer = 0
-        Dim myReader As SQLite.SQLiteDataReader
-        Dim sj As String = shiqu_time()
-        Dim sjml As String = getname(wym)
-        Dim sl_wz As Long = getzpzs(sjml)
-        Dim sl_sp As Long = getspzs(sjml)
-        Dim sql As String = "select * from sblist_xx where wym='" & Replace(wym, "'", "''") & "' and date(sj)='" & DateTime.Now.ToString("yyyy-MM-dd") & "'"
-        myReader = clsDb.ExecuteReader(sql)
-        If myReader.Read Then
-            ssjg = 1
-        End If
-        myReader.Close()
-        If ssjg = 0 Then
-            sql = "insert into sblist_xx(wym,sj,zpsl,spsl)values('" & Replace(wym, "'", "''") & "','" & sj & "'," & sl_wz & "," & sl_sp & ")"
-            clsDb.ExecuteNonQuery(sql)
-        Else
-            sql = "update sblist_xx set zpsl=" & sl_wz & ",spsl=" & sl_sp & " where wym='" & Replace(wym, "'", "''") & "' and date(sj)='" & DateTime.Now.ToString("yyyy-MM-dd") & "'"
-            clsDb.ExecuteNonQuery(sql)
-        End If
+        ' Each file's thread counts the folder and writes the day's row after the phone has been told it is done,
+        ' so the count and the write are made one at a time and the last one sees every file.
+        SyncLock countLock
+            Dim ssjg As Integer = 0
+            Dim myReader As SQLite.SQLiteDataReader
+            Dim sj As String = shiqu_time()
+            Dim sjml As String = getname(wym)
+            Dim sl_wz As Long = getzpzs(sjml)
+            Dim sl_sp As Long = getspzs(sjml)
+            Dim sql As String = "select * from sblist_xx where wym='" & Replace(wym, "'", "''") & "' and date(sj)='" & DateTime.Now.ToString("yyyy-MM-dd") & "'"
+            myReader = clsDb.ExecuteReader(sql)
+            If myReader.Read Then
+                ssjg = 1
+            End If
+            myReader.Close()
+            If ssjg = 0 Then
+                sql = "insert into sblist_xx(wym,sj,zpsl,spsl)values('" & Replace(wym, "'", "''") & "','" & sj & "'," & sl_wz & "," & sl_sp & ")"
+                clsDb.ExecuteNonQuery(sql)
+            Else
+                sql = "update sblist_xx set zpsl=" & sl_wz & ",spsl=" & sl_sp & " where wym='" & Replace(wym, "'", "''") & "' and date(sj)='" & DateTime.Now.ToString("yyyy-MM-dd") & "'"
+                clsDb.ExecuteNonQuery(sql)
+            End If
+        End SyncLock
         Form_new.list2()
     End Sub
 End Class
