@@ -265,6 +265,8 @@ Public Class Form1
             ListView1.Items(index).EnsureVisible() ' 确保选中的项可见
             ListView1.Items(index).Focused = True
         Else
+            ' The index is dropped, so a later refresh does not wait on this message again.
+            selectedIndex = -1
             MessageBox.Show(Global_language.language.GetString("form_a12"))
         End If
     End Sub

@@ -84,6 +84,20 @@ Public Class AlbumbackupTests
         Assert.False(issblist("w1"))
         Assert.Equal("", GlobalVariables.getwym("10.77.0.2"))
         Assert.Equal(0L, clsDb.ExecuteScalar("select count(*) from sblist"))
+
+        ' Once the phone in the last row is deleted, the refresh that a registration makes shows no stale box.
+        Globalsblist.AddOrUpdateSb("Pixel", "w1", "", "", "", "2026-12-01 10:00:00", "10.77.0.2", "7000")
+        Globalsblist.AddOrUpdateSb("Galaxy", "w2", "", "", "", "2026-12-01 10:00:00", "10.77.0.3", "7000")
+        ' The list keeps a selection only once its window handle exists.
+        Dim handle As IntPtr = window.ListView1.Handle
+        window.list()
+        window.ListView1.Items(1).Selected = True
+        Using boxes As New MessageBoxes
+            window.ToolStripButton5.PerformClick()
+            window.list()
+            Assert.Equal({"Delete this device? 手机：Galaxy", "The selected device no longer exists."}, boxes.Texts)
+        End Using
+        Assert.False(issblist("w2"))
     End Sub
 
     <Fact>
